@@ -1,0 +1,14 @@
+Namespace Payment
+Public Class pmPaypalCN
+    Implements IPayment
+
+    Public Function Recive(ByVal page As System.Web.UI.Page) As Order.OrderTransactionInfo Implements IPayment.Recive
+        Return Nothing
+    End Function
+
+    Public Function Send(ByVal orderID As Integer) As String Implements IPayment.Send
+        Return Nothing
+    End Function
+
+End Class
+End Namespace
