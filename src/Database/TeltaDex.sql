@@ -1,6 +1,8 @@
 -- TeltaDex shop schema for PostgreSQL: the tables, and one function for each stored procedure the
 -- library calls. Each function takes its parameters under the exact names the code sends (quoted,
--- without '@'), so Npgsql calls them as SELECT * FROM name("Param" := value, ...).
+-- without '@'), so Npgsql calls them as SELECT * FROM name("Param" := value, ...). Where one
+-- procedure serves rows and a count (IsCount, IsReCount), the count comes back in the first column.
+SET check_function_bodies = off;
 
 -- Keys: one row a key name, raised in one statement (Globals.GetKeys).
 CREATE TABLE nsf_Keys (KeyName text PRIMARY KEY, KeyValue integer NOT NULL DEFAULT 0);
@@ -29,3 +31,304 @@ CREATE FUNCTION nsf_Brand_UpdateBrandQuick("BrandID" integer, "ItemOrder" intege
   UPDATE nsf_Brand SET ItemOrder = "ItemOrder", IsValid = "IsValid" WHERE BrandID = "BrandID" $$;
 CREATE FUNCTION nsf_Brand_DeleteBrand("BrandID" integer) RETURNS void LANGUAGE sql AS $$
   DELETE FROM nsf_Brand WHERE BrandID = "BrandID" $$;
+
+-- Category: -1 is the root; the tree helper gives a category and all below it.
+CREATE TABLE nsf_Category (CategoryID integer PRIMARY KEY, CategoryName text NOT NULL DEFAULT '', CategoryFatherID integer NOT NULL DEFAULT -1,
+  Description text NOT NULL DEFAULT '', ItemOrder integer NOT NULL DEFAULT 0, ImagePath text NOT NULL DEFAULT '', IsValid boolean NOT NULL DEFAULT true,
+  MetaDescription text NOT NULL DEFAULT '', MetaKeywords text NOT NULL DEFAULT '');
+CREATE FUNCTION nsf_f_GetCategoryTree(categoryID integer) RETURNS TABLE(CategoryID integer, Depth integer) LANGUAGE sql AS $$
+  WITH RECURSIVE t(id, depth) AS (SELECT $1, 0 UNION ALL SELECT c.CategoryID, t.depth + 1 FROM nsf_Category c JOIN t ON c.CategoryFatherID = t.id)
+  SELECT id, depth FROM t $$;
+CREATE FUNCTION nsf_Category_AddCategory("CategoryID" text, "CategoryName" text, "CategoryFatherID" integer, "Description" text, "ItemOrder" integer,
+  "ImagePath" text, "IsValid" boolean, "MetaDescription" text, "MetaKeywords" text) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_Category VALUES ("CategoryID"::integer, "CategoryName", "CategoryFatherID", coalesce("Description", ''), "ItemOrder",
+    coalesce("ImagePath", ''), "IsValid", coalesce("MetaDescription", ''), coalesce("MetaKeywords", '')) $$;
+CREATE FUNCTION nsf_Category_UpdateCategory("CategoryID" text, "CategoryName" text, "CategoryFatherID" integer, "Description" text, "ItemOrder" integer,
+  "ImagePath" text, "IsValid" boolean, "MetaDescription" text, "MetaKeywords" text) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Category SET CategoryName = "CategoryName", CategoryFatherID = "CategoryFatherID", Description = coalesce("Description", ''),
+    ItemOrder = "ItemOrder", ImagePath = coalesce("ImagePath", ''), IsValid = "IsValid", MetaDescription = coalesce("MetaDescription", ''),
+    MetaKeywords = coalesce("MetaKeywords", '') WHERE CategoryID = "CategoryID"::integer $$;
+CREATE FUNCTION nsf_Category_UpdateCategoryQuick("CategoryID" text, "ItemOrder" integer, "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Category SET ItemOrder = "ItemOrder", IsValid = "IsValid" WHERE CategoryID = "CategoryID"::integer $$;
+CREATE FUNCTION nsf_Category_DeleteCategory("CategoryID" text) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_Category WHERE CategoryID = "CategoryID"::integer $$;
+CREATE FUNCTION nsf_Category_GetCategory("CategoryID" integer) RETURNS SETOF nsf_Category LANGUAGE sql AS $$
+  SELECT * FROM nsf_Category WHERE CategoryID = "CategoryID" $$;
+-- Called with the id as text (IsValidCategoryFatherID): the category and every category below it.
+CREATE FUNCTION nsf_Category_GetCategory("CategoryID" text) RETURNS SETOF nsf_Category LANGUAGE sql AS $$
+  SELECT c.* FROM nsf_Category c JOIN nsf_f_GetCategoryTree("CategoryID"::integer) t ON t.CategoryID = c.CategoryID ORDER BY t.Depth $$;
+-- -2 gives every category, any other id the children of that father.
+CREATE FUNCTION nsf_Category_GetCategoryList("CategoryFatherID" integer) RETURNS SETOF nsf_Category LANGUAGE sql AS $$
+  SELECT * FROM nsf_Category WHERE "CategoryFatherID" = -2 OR CategoryFatherID = "CategoryFatherID" ORDER BY ItemOrder, CategoryID $$;
+CREATE FUNCTION nsf_Category_GetCategoryChildList("categoryID" integer) RETURNS TABLE(CategoryID integer) LANGUAGE sql AS $$
+  SELECT CategoryID FROM nsf_f_GetCategoryTree("categoryID") WHERE Depth > 0 ORDER BY Depth, CategoryID $$;
+-- The path from the top category down to this one.
+CREATE FUNCTION nsf_Category_GetCategoryFatherList("CategoryID" integer) RETURNS TABLE(CategoryID integer, CategoryName text) LANGUAGE sql AS $$
+  WITH RECURSIVE p(id, name, father, depth) AS (
+    SELECT CategoryID, CategoryName, CategoryFatherID, 0 FROM nsf_Category WHERE CategoryID = "CategoryID"
+    UNION ALL SELECT c.CategoryID, c.CategoryName, c.CategoryFatherID, p.depth + 1 FROM nsf_Category c JOIN p ON c.CategoryID = p.father)
+  SELECT id, name FROM p ORDER BY depth DESC $$;
+CREATE FUNCTION nsf_Category_GetNProductbyCategory("CategoryID" integer) RETURNS integer LANGUAGE sql AS $$
+  SELECT count(*)::integer FROM nsf_f_GetProductIDByCategoryID("CategoryID") $$;
+
+-- Feature groups, items and their selectable values.
+CREATE TABLE nsf_FeatureGroup (FeatureGroupID integer PRIMARY KEY, FeatureGroupName text NOT NULL DEFAULT '', Description text NOT NULL DEFAULT '',
+  ItemOrder integer NOT NULL DEFAULT 0, IsValid boolean NOT NULL DEFAULT true);
+CREATE FUNCTION nsf_Feature_GetFeatureGroupList() RETURNS SETOF nsf_FeatureGroup LANGUAGE sql AS $$
+  SELECT * FROM nsf_FeatureGroup ORDER BY ItemOrder, FeatureGroupID $$;
+CREATE FUNCTION nsf_Feature_GetFeatureGroup("FeatureGroupID" integer) RETURNS SETOF nsf_FeatureGroup LANGUAGE sql AS $$
+  SELECT * FROM nsf_FeatureGroup WHERE FeatureGroupID = "FeatureGroupID" $$;
+CREATE FUNCTION nsf_GetProductFeatureGroup("FeatureGroupID" integer) RETURNS SETOF nsf_FeatureGroup LANGUAGE sql AS $$
+  SELECT * FROM nsf_FeatureGroup WHERE FeatureGroupID = "FeatureGroupID" $$;
+CREATE FUNCTION nsf_Feature_AddFeatureGroup("FeatureGroupID" integer, "FeatureGroupName" text, "Description" text, "ItemOrder" integer, "IsValid" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_FeatureGroup VALUES ("FeatureGroupID", "FeatureGroupName", "Description", "ItemOrder", "IsValid") $$;
+-- IsQuick changes only the order and the valid flag.
+CREATE FUNCTION nsf_Feature_UpdateFeatureGroup("FeatureGroupID" integer, "FeatureGroupName" text, "Description" text, "ItemOrder" integer,
+  "IsValid" boolean, "IsQuick" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_FeatureGroup SET ItemOrder = "ItemOrder", IsValid = "IsValid",
+    FeatureGroupName = CASE WHEN "IsQuick" THEN FeatureGroupName ELSE "FeatureGroupName" END,
+    Description = CASE WHEN "IsQuick" THEN Description ELSE "Description" END
+  WHERE FeatureGroupID = "FeatureGroupID" $$;
+CREATE TABLE nsf_FeatureItem (FeatureID integer PRIMARY KEY, FeatureGroupID integer NOT NULL DEFAULT 0, FeatureName text NOT NULL DEFAULT '',
+  DataType integer NOT NULL DEFAULT 0, Description text NOT NULL DEFAULT '', SelectType integer NOT NULL DEFAULT 0, IsSearch boolean NOT NULL DEFAULT false,
+  IsValid boolean NOT NULL DEFAULT true, ItemOrder integer NOT NULL DEFAULT 0);
+CREATE FUNCTION nsf_Feature_GetFeatureItemList("FeatureGroupID" integer, "IsCount" boolean) RETURNS SETOF nsf_FeatureItem LANGUAGE plpgsql AS $$
+BEGIN
+  IF "IsCount" THEN
+    RETURN QUERY SELECT * FROM jsonb_populate_record(NULL::nsf_FeatureItem, jsonb_build_object('featureid',
+      (SELECT count(*) FROM nsf_FeatureItem WHERE FeatureGroupID = "FeatureGroupID")));
+  ELSE
+    RETURN QUERY SELECT * FROM nsf_FeatureItem WHERE FeatureGroupID = "FeatureGroupID" ORDER BY ItemOrder, FeatureID;
+  END IF;
+END $$;
+CREATE FUNCTION nsf_Feature_GetFeatureItem("FeatureID" integer) RETURNS SETOF nsf_FeatureItem LANGUAGE sql AS $$
+  SELECT * FROM nsf_FeatureItem WHERE FeatureID = "FeatureID" $$;
+CREATE FUNCTION nsf_Feature_AddFeatureItem("FeatureID" integer, "FeatureGroupID" integer, "FeatureName" text, "DataType" integer, "Description" text,
+  "SelectType" integer, "IsSearch" boolean, "IsValid" boolean, "ItemOrder" integer) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_FeatureItem VALUES ("FeatureID", "FeatureGroupID", "FeatureName", "DataType", coalesce("Description", ''), "SelectType",
+    "IsSearch", "IsValid", "ItemOrder") $$;
+CREATE FUNCTION nsf_Feature_UpdateFeatureItem("FeatureID" integer, "FeatureName" text, "DataType" integer, "Description" text, "SelectType" integer,
+  "IsSearch" boolean, "IsValid" boolean, "ItemOrder" integer, "IsQuick" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_FeatureItem SET ItemOrder = "ItemOrder", IsValid = "IsValid",
+    FeatureName = CASE WHEN "IsQuick" THEN FeatureName ELSE "FeatureName" END,
+    DataType = CASE WHEN "IsQuick" THEN DataType ELSE "DataType" END,
+    Description = CASE WHEN "IsQuick" THEN Description ELSE "Description" END,
+    SelectType = CASE WHEN "IsQuick" THEN SelectType ELSE "SelectType" END,
+    IsSearch = CASE WHEN "IsQuick" THEN IsSearch ELSE "IsSearch" END
+  WHERE FeatureID = "FeatureID" $$;
+CREATE TABLE nsf_FeatureSelect (FeatureSelectID integer PRIMARY KEY, FeatureID integer NOT NULL DEFAULT 0, FeatureValue text NOT NULL DEFAULT '',
+  IsValid boolean NOT NULL DEFAULT true);
+CREATE FUNCTION nsf_Feature_GetFeatureSelectList("FeatureID" integer) RETURNS SETOF nsf_FeatureSelect LANGUAGE sql AS $$
+  SELECT * FROM nsf_FeatureSelect WHERE FeatureID = "FeatureID" ORDER BY FeatureSelectID $$;
+CREATE FUNCTION nsf_Feature_AddFeatureSelect("FeatureSelectID" integer, "FeatureID" integer, "FeatureValue" text, "IsValid" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_FeatureSelect VALUES ("FeatureSelectID", "FeatureID", "FeatureValue", "IsValid") $$;
+CREATE FUNCTION nsf_Feature_UpdateFeatureSelect("FeatureSelectID" integer, "FeatureValue" text, "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_FeatureSelect SET FeatureValue = "FeatureValue", IsValid = "IsValid" WHERE FeatureSelectID = "FeatureSelectID" $$;
+
+-- Currency
+CREATE TABLE nsf_Currency (CurrencyID integer PRIMARY KEY, Code text NOT NULL DEFAULT '', Description text NOT NULL DEFAULT '');
+CREATE FUNCTION nsf_Currency_GetCurrencyList() RETURNS SETOF nsf_Currency LANGUAGE sql AS $$ SELECT * FROM nsf_Currency ORDER BY CurrencyID $$;
+CREATE FUNCTION nsf_Currency_GetCurrency("CurrencyID" integer) RETURNS SETOF nsf_Currency LANGUAGE sql AS $$
+  SELECT * FROM nsf_Currency WHERE CurrencyID = "CurrencyID" $$;
+CREATE FUNCTION nsf_Currency_AddCurrency("CurrencyID" integer, "Description" text, "Code" text) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_Currency VALUES ("CurrencyID", "Code", coalesce("Description", '')) $$;
+CREATE FUNCTION nsf_Currency_UpdateCurrency("CurrencyID" integer, "Code" text, "Description" text) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Currency SET Code = "Code", Description = coalesce("Description", '') WHERE CurrencyID = "CurrencyID" $$;
+CREATE FUNCTION nsf_Currency_DeleteCurrency("CurrencyID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_Currency WHERE CurrencyID = "CurrencyID" $$;
+
+-- Ad
+CREATE TABLE nsf_Ad (AdID integer PRIMARY KEY, PageName text NOT NULL DEFAULT '', Placement integer NOT NULL DEFAULT 0, AdText text NOT NULL DEFAULT '',
+  DateExpire date NOT NULL DEFAULT current_date, IsValid boolean NOT NULL DEFAULT true);
+CREATE FUNCTION nsf_Ad_GetAdList("PageName" text, "Placement" integer) RETURNS SETOF nsf_Ad LANGUAGE sql AS $$
+  SELECT * FROM nsf_Ad WHERE PageName = "PageName" AND Placement = "Placement" ORDER BY AdID $$;
+CREATE FUNCTION nsf_Ad_GetAdInfo("AdID" integer) RETURNS SETOF nsf_Ad LANGUAGE sql AS $$ SELECT * FROM nsf_Ad WHERE AdID = "AdID" $$;
+CREATE FUNCTION nsf_Ad_AddAd("AdID" integer, "PageName" text, "Placement" integer, "AdText" text, "DateExpire" date, "IsValid" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_Ad VALUES ("AdID", "PageName", "Placement", coalesce("AdText", ''), "DateExpire", "IsValid") $$;
+CREATE FUNCTION nsf_Ad_UpdateAd("AdID" integer, "AdText" text, "DateExpire" date, "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Ad SET AdText = coalesce("AdText", ''), DateExpire = "DateExpire", IsValid = "IsValid" WHERE AdID = "AdID" $$;
+CREATE FUNCTION nsf_Ad_DeleteAd("AdID" integer) RETURNS void LANGUAGE sql AS $$ DELETE FROM nsf_Ad WHERE AdID = "AdID" $$;
+
+-- Speed bar
+CREATE TABLE nsf_SpeedBar (BarID integer PRIMARY KEY, Title text NOT NULL DEFAULT '', URL text NOT NULL DEFAULT '', ToolTip text NOT NULL DEFAULT '',
+  ItemOrder integer NOT NULL DEFAULT 0, IsValid boolean NOT NULL DEFAULT true, Css text NOT NULL DEFAULT '');
+CREATE FUNCTION nsf_SpeedBar_GetSpeedBarList() RETURNS SETOF nsf_SpeedBar LANGUAGE sql AS $$ SELECT * FROM nsf_SpeedBar ORDER BY ItemOrder, BarID $$;
+CREATE FUNCTION nsf_SpeedBar_GetSpeedBar("BarID" integer) RETURNS SETOF nsf_SpeedBar LANGUAGE sql AS $$
+  SELECT * FROM nsf_SpeedBar WHERE BarID = "BarID" $$;
+CREATE FUNCTION nsf_SpeedBar_AddSpeedBar("BarID" integer, "Title" text, "URL" text, "ToolTip" text, "ItemOrder" integer, "IsValid" boolean, "Css" text)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_SpeedBar VALUES ("BarID", "Title", coalesce("URL", ''), coalesce("ToolTip", ''), "ItemOrder", "IsValid", coalesce("Css", '')) $$;
+CREATE FUNCTION nsf_SpeedBar_UpdateSpeedBar("BarID" integer, "Title" text, "URL" text, "ToolTip" text, "ItemOrder" integer, "IsValid" boolean, "Css" text)
+  RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_SpeedBar SET Title = "Title", URL = coalesce("URL", ''), ToolTip = coalesce("ToolTip", ''), ItemOrder = "ItemOrder", IsValid = "IsValid",
+    Css = coalesce("Css", '') WHERE BarID = "BarID" $$;
+CREATE FUNCTION nsf_SpeedBar_UpdateSpeedBarQuick("BarID" integer, "ItemOrder" integer, "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_SpeedBar SET ItemOrder = "ItemOrder", IsValid = "IsValid" WHERE BarID = "BarID" $$;
+CREATE FUNCTION nsf_SpeedBar_DeleteSpeedBar("BarID" integer) RETURNS void LANGUAGE sql AS $$ DELETE FROM nsf_SpeedBar WHERE BarID = "BarID" $$;
+
+-- Product
+CREATE TABLE nsf_Product (ProductID integer PRIMARY KEY, ProductCode text NOT NULL DEFAULT '', ProductName text NOT NULL DEFAULT '',
+  ProductType integer NOT NULL DEFAULT 0, CategoryID integer NOT NULL DEFAULT -1, Description text NOT NULL DEFAULT '', Unit text NOT NULL DEFAULT '',
+  Price numeric NOT NULL DEFAULT 0, ListPrice numeric NOT NULL DEFAULT 0, StorageQty integer NOT NULL DEFAULT 0, StorageQtyLimit integer NOT NULL DEFAULT 0,
+  MinOrderAmount integer NOT NULL DEFAULT 0, Weight numeric NOT NULL DEFAULT 0, IsStorageAlert boolean NOT NULL DEFAULT false,
+  IsFreeshipping boolean NOT NULL DEFAULT false, IsSpecialOffer boolean NOT NULL DEFAULT false, IsSellWell boolean NOT NULL DEFAULT false,
+  IsValid boolean NOT NULL DEFAULT true, IsNewArrival boolean NOT NULL DEFAULT false, IsGlobalDiscounts boolean NOT NULL DEFAULT false,
+  FeatureGroupID integer NOT NULL DEFAULT 0, ManufacturerID integer NOT NULL DEFAULT 0, IsCommend boolean NOT NULL DEFAULT false,
+  ShopID integer NOT NULL DEFAULT 0, agencyFee numeric NOT NULL DEFAULT 0, InternalShippingFee numeric NOT NULL DEFAULT 0,
+  InternationalShippingFee numeric NOT NULL DEFAULT 0, CurrencyID integer NOT NULL DEFAULT 0, ProductURL text NOT NULL DEFAULT '',
+  AttributeXML text NOT NULL DEFAULT '', ItemOrder integer NOT NULL DEFAULT 0);
+-- Images (Type 0 is the normal image), feature values and reviews are written by the shop's other tools.
+CREATE TABLE nsf_ProductImage (ImageID serial PRIMARY KEY, ProductID integer NOT NULL, ImagePath text NOT NULL DEFAULT '', Type integer NOT NULL DEFAULT 0);
+CREATE TABLE nsf_ProductFeature (ProductID integer NOT NULL, FeatureID integer NOT NULL, FeatureValue text NOT NULL DEFAULT '', PRIMARY KEY (ProductID, FeatureID));
+CREATE TABLE nsf_ProductReview (ReviewID serial PRIMARY KEY, ProductID integer NOT NULL, Rating integer NOT NULL DEFAULT 0, IsRecommend boolean NOT NULL DEFAULT false);
+CREATE TABLE nsf_ProductCategory (ProductID integer NOT NULL, CategoryID integer NOT NULL, PRIMARY KEY (ProductID, CategoryID));
+CREATE VIEW nsf_ProductList AS SELECT p.*, coalesce((SELECT i.ImagePath FROM nsf_ProductImage i WHERE i.ProductID = p.ProductID AND i.Type = 0
+  ORDER BY i.ImageID LIMIT 1), '') AS ImagePath FROM nsf_Product p;
+-- The products of a category and of every category below it, by their own category or by nsf_ProductCategory.
+CREATE FUNCTION nsf_f_GetProductIDByCategoryID(categoryID integer) RETURNS TABLE(ProductID integer) LANGUAGE sql AS $$
+  SELECT p.ProductID FROM nsf_Product p JOIN nsf_f_GetCategoryTree($1) t ON t.CategoryID = p.CategoryID
+  UNION SELECT c.ProductID FROM nsf_ProductCategory c JOIN nsf_f_GetCategoryTree($1) t ON t.CategoryID = c.CategoryID $$;
+CREATE FUNCTION nsf_Product_AddProduct("ProductID" integer, "ProductCode" text, "ProductName" text, "ProductType" integer, "CategoryID" integer,
+  "Description" text, "Unit" text, "Price" numeric, "ListPrice" numeric, "StorageQty" integer, "StorageQtyLimit" integer, "MinOrderAmount" integer,
+  "Weight" numeric, "IsStorageAlert" boolean, "IsFreeshipping" boolean, "IsSpecialOffer" boolean, "IsSellWell" boolean, "IsValid" boolean,
+  "IsNewArrival" boolean, "IsGlobalDiscounts" boolean, "ManufacturerID" integer, "IsCommend" boolean, "ShopID" integer, "agencyFee" numeric,
+  "InternalShippingFee" numeric, "InternationalShippingFee" numeric, "CurrencyID" integer, "ProductURL" text) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_Product (ProductID, ProductCode, ProductName, ProductType, CategoryID, Description, Unit, Price, ListPrice, StorageQty,
+    StorageQtyLimit, MinOrderAmount, Weight, IsStorageAlert, IsFreeshipping, IsSpecialOffer, IsSellWell, IsValid, IsNewArrival, IsGlobalDiscounts,
+    ManufacturerID, IsCommend, ShopID, agencyFee, InternalShippingFee, InternationalShippingFee, CurrencyID, ProductURL)
+  VALUES ("ProductID", coalesce("ProductCode", ''), "ProductName", "ProductType", "CategoryID", coalesce("Description", ''), coalesce("Unit", ''),
+    "Price", "ListPrice", "StorageQty", "StorageQtyLimit", "MinOrderAmount", "Weight", "IsStorageAlert", "IsFreeshipping", "IsSpecialOffer",
+    "IsSellWell", "IsValid", "IsNewArrival", "IsGlobalDiscounts", "ManufacturerID", "IsCommend", "ShopID", "agencyFee", "InternalShippingFee",
+    "InternationalShippingFee", "CurrencyID", coalesce("ProductURL", '')) $$;
+CREATE FUNCTION nsf_Product_UpdateProduct("ProductID" integer, "ProductCode" text, "ProductName" text, "ProductType" integer, "CategoryID" text,
+  "Description" text, "Unit" text, "Price" numeric, "ListPrice" numeric, "StorageQty" integer, "StorageQtyLimit" integer, "MinOrderAmount" integer,
+  "Weight" numeric, "IsStorageAlert" boolean, "IsFreeshipping" boolean, "IsSpecialOffer" boolean, "IsSellWell" boolean, "IsValid" boolean,
+  "IsNewArrival" boolean, "IsGlobalDiscounts" boolean, "FeatureGroupID" integer, "ManufacturerID" integer, "IsCommend" boolean, "ShopID" integer,
+  "agencyFee" numeric, "InternalShippingFee" numeric, "InternationalShippingFee" numeric, "CurrencyID" integer, "ProductURL" text)
+  RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Product SET ProductCode = coalesce("ProductCode", ''), ProductName = "ProductName", ProductType = "ProductType",
+    CategoryID = "CategoryID"::integer, Description = coalesce("Description", ''), Unit = coalesce("Unit", ''), Price = "Price", ListPrice = "ListPrice",
+    StorageQty = "StorageQty", StorageQtyLimit = "StorageQtyLimit", MinOrderAmount = "MinOrderAmount", Weight = "Weight",
+    IsStorageAlert = "IsStorageAlert", IsFreeshipping = "IsFreeshipping", IsSpecialOffer = "IsSpecialOffer", IsSellWell = "IsSellWell",
+    IsValid = "IsValid", IsNewArrival = "IsNewArrival", IsGlobalDiscounts = "IsGlobalDiscounts", FeatureGroupID = "FeatureGroupID",
+    ManufacturerID = "ManufacturerID", IsCommend = "IsCommend", ShopID = "ShopID", agencyFee = "agencyFee",
+    InternalShippingFee = "InternalShippingFee", InternationalShippingFee = "InternationalShippingFee", CurrencyID = "CurrencyID",
+    ProductURL = coalesce("ProductURL", '') WHERE ProductID = "ProductID" $$;
+CREATE FUNCTION nsf_Product_UpdateProductQuick("ProductID" integer, "IsSpecialOffer" boolean, "IsSellWell" boolean, "IsValid" boolean,
+  "IsNewArrival" boolean, "IsCommend" boolean, "ItemOrder" integer) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Product SET IsSpecialOffer = "IsSpecialOffer", IsSellWell = "IsSellWell", IsValid = "IsValid", IsNewArrival = "IsNewArrival",
+    IsCommend = "IsCommend", ItemOrder = "ItemOrder" WHERE ProductID = "ProductID" $$;
+CREATE FUNCTION nsf_Product_DeleteProduct("ProductID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_ProductCategory WHERE ProductID = "ProductID";
+  DELETE FROM nsf_Product WHERE ProductID = "ProductID" $$;
+CREATE FUNCTION nsf_Product_DeleteProductImage("ID" integer, "IsProductID" boolean) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_ProductImage WHERE CASE WHEN "IsProductID" THEN ProductID ELSE ImageID END = "ID" $$;
+CREATE FUNCTION nsf_Product_GetProduct("ProductID" integer) RETURNS SETOF nsf_ProductList LANGUAGE sql AS $$
+  SELECT * FROM nsf_ProductList WHERE ProductID = "ProductID" $$;
+-- A page of products: strWhere is SQL text, fldName the sort column, OrderType true for descending. IsReCount gives the count.
+CREATE FUNCTION nsf_Product_GetProductList("fldName" text, "OrderType" boolean, "IsReCount" boolean DEFAULT false, "PageSize" integer DEFAULT 0,
+  "PageIndex" integer DEFAULT 1, "strWhere" text DEFAULT '') RETURNS SETOF nsf_ProductList LANGUAGE plpgsql AS $$
+DECLARE cond text := coalesce(nullif(trim("strWhere"), ''), 'true');
+BEGIN
+  IF "IsReCount" THEN
+    RETURN QUERY EXECUTE 'SELECT * FROM jsonb_populate_record(NULL::nsf_ProductList, jsonb_build_object(''productid'',
+      (SELECT count(*) FROM nsf_ProductList WHERE ' || cond || ')))';
+  ELSE
+    RETURN QUERY EXECUTE 'SELECT * FROM nsf_ProductList WHERE ' || cond || ' ORDER BY ' || "fldName" || CASE WHEN "OrderType" THEN ' DESC' ELSE '' END
+      || ', ProductID LIMIT $1 OFFSET $2' USING "PageSize", ("PageIndex" - 1) * "PageSize";
+  END IF;
+END $$;
+CREATE FUNCTION nsf_Product_GetProductIDByCategoryID("CategoryID" integer) RETURNS TABLE(ProductID integer) LANGUAGE sql AS $$
+  SELECT ProductID FROM nsf_f_GetProductIDByCategoryID("CategoryID") ORDER BY ProductID $$;
+CREATE FUNCTION nsf_Product_GetCategoryID("ProductID" integer) RETURNS integer LANGUAGE sql AS $$
+  SELECT CategoryID FROM nsf_Product WHERE ProductID = "ProductID" $$;
+CREATE FUNCTION nsf_Product_GetAttributeXML("ProductID" integer) RETURNS text LANGUAGE sql AS $$
+  SELECT AttributeXML FROM nsf_Product WHERE ProductID = "ProductID" $$;
+CREATE FUNCTION nsf_Product_UpdateAttributeXML("ProductID" integer, "AttributeXML" text) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Product SET AttributeXML = coalesce("AttributeXML", '') WHERE ProductID = "ProductID" $$;
+CREATE FUNCTION nsf_Product_GetProductImageList("productID" integer, "Type" integer) RETURNS SETOF nsf_ProductImage LANGUAGE sql AS $$
+  SELECT * FROM nsf_ProductImage WHERE ProductID = "productID" AND Type = "Type" ORDER BY ImageID $$;
+CREATE FUNCTION nsf_Product_GetProductFeature("ProductID" integer) RETURNS TABLE(FeatureName text, FeatureValue text) LANGUAGE sql AS $$
+  SELECT i.FeatureName, f.FeatureValue FROM nsf_ProductFeature f JOIN nsf_FeatureItem i ON i.FeatureID = f.FeatureID
+  WHERE f.ProductID = "ProductID" ORDER BY i.ItemOrder, i.FeatureID $$;
+CREATE FUNCTION nsf_Product_GetProductrating("productID" integer) RETURNS TABLE(Rating numeric, RatingQty integer, RecommendQty integer) LANGUAGE sql AS $$
+  SELECT coalesce(avg(r.Rating), 0), count(*)::integer, count(*) FILTER (WHERE r.IsRecommend)::integer FROM nsf_ProductReview r
+  WHERE r.ProductID = "productID" $$;
+-- Showcase lists: valid products of a category (and below) that carry the flag.
+CREATE FUNCTION nsf_f_GetShowcase(categoryID integer) RETURNS SETOF nsf_ProductList LANGUAGE sql AS $$
+  SELECT * FROM nsf_ProductList WHERE IsValid AND ProductID IN (SELECT ProductID FROM nsf_f_GetProductIDByCategoryID($1)) ORDER BY ItemOrder, ProductID $$;
+CREATE FUNCTION nsf_Product_GetSellWellProducts("CategoryID" integer) RETURNS SETOF nsf_ProductList LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetShowcase("CategoryID") WHERE IsSellWell $$;
+CREATE FUNCTION nsf_Product_GetNewArrivalProducts("CategoryID" integer) RETURNS SETOF nsf_ProductList LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetShowcase("CategoryID") WHERE IsNewArrival $$;
+CREATE FUNCTION nsf_Product_GetSpecialOfferProducts("CategoryID" integer) RETURNS SETOF nsf_ProductList LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetShowcase("CategoryID") WHERE IsSpecialOffer $$;
+CREATE FUNCTION nsf_Product_GetCommendProducts("CategoryID" integer) RETURNS SETOF nsf_ProductList LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetShowcase("CategoryID") WHERE IsCommend $$;
+-- Product categories
+CREATE FUNCTION nsf_Product_AddProductCategory("CategoryID" integer, "ProductID" integer) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_ProductCategory VALUES ("ProductID", "CategoryID") ON CONFLICT DO NOTHING $$;
+CREATE FUNCTION nsf_Product_DeleteProductCategory("CategoryID" integer, "ProductID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_ProductCategory WHERE ProductID = "ProductID" AND CategoryID = "CategoryID" $$;
+CREATE FUNCTION nsf_Product_GetProductCategoryList("ProductID" integer) RETURNS TABLE(CategoryID integer) LANGUAGE sql AS $$
+  SELECT c.CategoryID FROM nsf_ProductCategory c WHERE c.ProductID = "ProductID" ORDER BY c.CategoryID $$;
+-- Descriptors
+CREATE TABLE nsf_ProductDescriptor (DescriptorID integer PRIMARY KEY, ProductID integer NOT NULL DEFAULT 0, Title text NOT NULL DEFAULT '',
+  Descriptor text NOT NULL DEFAULT '', IsBulletedList boolean NOT NULL DEFAULT false, ItemOrder integer NOT NULL DEFAULT 0, IsValid boolean NOT NULL DEFAULT true);
+CREATE FUNCTION nsf_Product_AddProductDescriptor("DescriptorID" integer, "ProductID" integer, "Title" text, "Descriptor" text,
+  "IsBulletedList" boolean, "ItemOrder" integer, "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_ProductDescriptor VALUES ("DescriptorID", "ProductID", coalesce("Title", ''), coalesce("Descriptor", ''), "IsBulletedList",
+    "ItemOrder", "IsValid") $$;
+CREATE FUNCTION nsf_Product_UpdateProductDescriptor("DescriptorID" integer, "Descriptor" text, "IsBulletedList" boolean, "ItemOrder" integer,
+  "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_ProductDescriptor SET Descriptor = coalesce("Descriptor", ''), IsBulletedList = "IsBulletedList", ItemOrder = "ItemOrder",
+    IsValid = "IsValid" WHERE DescriptorID = "DescriptorID" $$;
+CREATE FUNCTION nsf_Product_DeleteProductDescriptor("DescriptorID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_ProductDescriptor WHERE DescriptorID = "DescriptorID" $$;
+CREATE FUNCTION nsf_Product_GetProductProductDescriptor("ProductID" integer) RETURNS SETOF nsf_ProductDescriptor LANGUAGE sql AS $$
+  SELECT * FROM nsf_ProductDescriptor WHERE ProductID = "ProductID" ORDER BY ItemOrder, DescriptorID $$;
+-- Links from product A to product B, listed as B's name, image and price.
+CREATE TABLE nsf_ProductLinks (ProductLinksID integer PRIMARY KEY, ProductAID integer NOT NULL, ProductBID integer NOT NULL, LinkType integer NOT NULL DEFAULT 0);
+CREATE FUNCTION nsf_Product_AddProductLinks("ProductLinksID" integer, "ProductAID" integer, "ProductBID" integer, "LinkType" integer)
+  RETURNS void LANGUAGE sql AS $$ INSERT INTO nsf_ProductLinks VALUES ("ProductLinksID", "ProductAID", "ProductBID", "LinkType") $$;
+CREATE FUNCTION nsf_Product_UpdateProducLinks("ProductLinksID" integer, "LinkType" integer) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_ProductLinks SET LinkType = "LinkType" WHERE ProductLinksID = "ProductLinksID" $$;
+CREATE FUNCTION nsf_Product_DeleteProductLinks("productLinksID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_ProductLinks WHERE ProductLinksID = "productLinksID" $$;
+CREATE FUNCTION nsf_Product_GetProductLinksList("ProductID" integer)
+  RETURNS TABLE(ProductLinksID integer, LinkType integer, ProductID integer, ProductName text, ImagePath text, Price numeric) LANGUAGE sql AS $$
+  SELECT l.ProductLinksID, l.LinkType, p.ProductID, p.ProductName, p.ImagePath, p.Price FROM nsf_ProductLinks l
+  JOIN nsf_ProductList p ON p.ProductID = l.ProductBID WHERE l.ProductAID = "ProductID" ORDER BY l.ProductLinksID $$;
+-- Featured products of a category: the product's columns with the featured row's ID, CategoryID, ItemOrder and IsValid.
+CREATE TABLE nsf_FeatureProduct (ID serial PRIMARY KEY, ProductID integer NOT NULL, CategoryID integer NOT NULL DEFAULT -1,
+  ItemOrder integer NOT NULL DEFAULT 0, IsValid boolean NOT NULL DEFAULT true);
+CREATE VIEW nsf_FeatureProductList AS SELECT (jsonb_populate_record(p, jsonb_build_object('categoryid', f.CategoryID, 'itemorder', f.ItemOrder,
+  'isvalid', f.IsValid))).*, f.ID FROM nsf_FeatureProduct f JOIN nsf_ProductList p ON p.ProductID = f.ProductID;
+CREATE FUNCTION nsf_Product_GetFeatureProducts("CategoryID" integer) RETURNS SETOF nsf_FeatureProductList LANGUAGE sql AS $$
+  SELECT * FROM nsf_FeatureProductList WHERE CategoryID = "CategoryID" ORDER BY ItemOrder, ID $$;
+CREATE FUNCTION nsf_Product_AddFeatureProducts("ProductID" integer, "CategoryID" integer, "ItemOrder" integer, "IsValid" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_FeatureProduct (ProductID, CategoryID, ItemOrder, IsValid) VALUES ("ProductID", "CategoryID", "ItemOrder", "IsValid") $$;
+CREATE FUNCTION nsf_Product_UpdateFeatureProducts("ID" integer, "ItemOrder" integer, "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_FeatureProduct SET ItemOrder = "ItemOrder", IsValid = "IsValid" WHERE ID = "ID" $$;
+CREATE FUNCTION nsf_Product_DeleteFeatureProducts("ID" integer) RETURNS void LANGUAGE sql AS $$ DELETE FROM nsf_FeatureProduct WHERE ID = "ID" $$;
+-- Attribute templates
+CREATE TABLE nsf_ProductAttributeTemplate (ProductAttributeID integer PRIMARY KEY, AttributeName text NOT NULL DEFAULT '',
+  SelectionList text NOT NULL DEFAULT '', Description text NOT NULL DEFAULT '', AttributeType integer NOT NULL DEFAULT 0);
+CREATE FUNCTION nsf_Product_AddProductAttributeTemplate("ProductAttributeID" integer, "AttributeName" text, "SelectionList" text,
+  "Description" text, "AttributeType" text) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_ProductAttributeTemplate VALUES ("ProductAttributeID", "AttributeName", coalesce("SelectionList", ''),
+    coalesce("Description", ''), "AttributeType"::integer) $$;
+CREATE FUNCTION nsf_Product_UpdateProductAttributeTemplate("ProductAttributeID" integer, "AttributeName" text, "SelectionList" text,
+  "Description" text, "AttributeType" text) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_ProductAttributeTemplate SET AttributeName = "AttributeName", SelectionList = coalesce("SelectionList", ''),
+    Description = coalesce("Description", ''), AttributeType = "AttributeType"::integer WHERE ProductAttributeID = "ProductAttributeID" $$;
+CREATE FUNCTION nsf_Product_DeleteProductAttributeTemplate("ProductAttributeID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_ProductAttributeTemplate WHERE ProductAttributeID = "ProductAttributeID" $$;
+CREATE FUNCTION nsf_Product_GetProductAttributeTemplateList() RETURNS SETOF nsf_ProductAttributeTemplate LANGUAGE sql AS $$
+  SELECT * FROM nsf_ProductAttributeTemplate ORDER BY ProductAttributeID $$;
+CREATE FUNCTION nsf_Product_GetProductAttributeTemplate("ProductAttributeID" integer) RETURNS SETOF nsf_ProductAttributeTemplate LANGUAGE sql AS $$
+  SELECT * FROM nsf_ProductAttributeTemplate WHERE ProductAttributeID = "ProductAttributeID" $$;

@@ -78,7 +78,7 @@ Namespace Feature
         Public Function AddFeatureGroup(produtFeaturGroupInfo As FeatureGroupInfo) As Integer
             Dim db As Database = DatabaseFactory.CreateDatabase()
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_Feature_AddFeatureGroup")
-            Dim newfeatureGroupID As Integer = CInt("")
+            Dim newfeatureGroupID As Integer = Globals.GetKeys("FeatureGroupID", "")
 
             db.AddInParameter(dbCommand, "@FeatureGroupID", DbType.Int32, newfeatureGroupID)
             ' Every single quote is doubled before the value is bound, e.g. O'Neil is sent as
@@ -179,7 +179,7 @@ Namespace Feature
         Public Function AddFeaturItem(featureItem As FeatureItemInfo) As Integer
             Dim db As Database = DatabaseFactory.CreateDatabase()
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_Feature_AddFeatureItem")
-            Dim newFeatureID As Integer = CInt("")
+            Dim newFeatureID As Integer = Globals.GetKeys("FeatureID", "")
 
             db.AddInParameter(dbCommand, "@FeatureID", DbType.Int32, newFeatureID)
             db.AddInParameter(dbCommand, "@FeatureGroupID", DbType.Int32, featureItem.FeatureGroupID)
@@ -249,7 +249,7 @@ Namespace Feature
             Dim db As Database = DatabaseFactory.CreateDatabase()
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_Feature_AddFeatureSelect")
 
-            Dim newFeatureSeletID As Integer = CInt("")
+            Dim newFeatureSeletID As Integer = Globals.GetKeys("FeatureSelectID", "")
 
             db.AddInParameter(dbCommand, "@FeatureSelectID", DbType.Int32, newFeatureSeletID)
             db.AddInParameter(dbCommand, "@FeatureID", DbType.Int32, featureID)

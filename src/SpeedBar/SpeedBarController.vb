@@ -62,6 +62,7 @@ Namespace SpeedBar
                     Loop
 
                 End Using
+                HttpContext.Current.Cache.Insert("SpeedBar", objSpeedBarList)
                 Return objSpeedBarList
             Else
                 Return objSpeedBarList
