@@ -332,3 +332,273 @@ CREATE FUNCTION nsf_Product_GetProductAttributeTemplateList() RETURNS SETOF nsf_
   SELECT * FROM nsf_ProductAttributeTemplate ORDER BY ProductAttributeID $$;
 CREATE FUNCTION nsf_Product_GetProductAttributeTemplate("ProductAttributeID" integer) RETURNS SETOF nsf_ProductAttributeTemplate LANGUAGE sql AS $$
   SELECT * FROM nsf_ProductAttributeTemplate WHERE ProductAttributeID = "ProductAttributeID" $$;
+
+-- Orders: lines, notes and a page list whose SqlWhere is SQL text.
+CREATE TABLE nsf_Order (OrderID integer PRIMARY KEY, OrderNumber text NOT NULL DEFAULT '', UserName text NOT NULL DEFAULT '',
+  ProductSubtotalFee numeric NOT NULL DEFAULT 0, DiscountFee numeric NOT NULL DEFAULT 0, CouponFee numeric NOT NULL DEFAULT 0,
+  ShippingFee numeric NOT NULL DEFAULT 0, TotalFee numeric NOT NULL DEFAULT 0, OrderStatus integer NOT NULL DEFAULT 0,
+  NeedInvoice boolean NOT NULL DEFAULT false, InvoiceTitle text NOT NULL DEFAULT '', ShippingMethodID integer NOT NULL DEFAULT 0,
+  PaymentMethodID integer NOT NULL DEFAULT 0, OrderDate timestamp NOT NULL DEFAULT now(), SendDate timestamp, CustomerNote text NOT NULL DEFAULT '',
+  ShipName text NOT NULL DEFAULT '', ShipAddress text NOT NULL DEFAULT '', ShipAddress2 text NOT NULL DEFAULT '', ShipAreaID text NOT NULL DEFAULT '',
+  ShipArea text NOT NULL DEFAULT '', ShipCity text NOT NULL DEFAULT '', ShipState text NOT NULL DEFAULT '', ShipPostalCode text NOT NULL DEFAULT '',
+  ShipCountry text NOT NULL DEFAULT '', ShipPhone text NOT NULL DEFAULT '', BillingName text NOT NULL DEFAULT '', BillingCountry text NOT NULL DEFAULT '',
+  BillingState text NOT NULL DEFAULT '', BillingCity text NOT NULL DEFAULT '', BillingArea text NOT NULL DEFAULT '', BillingAddress text NOT NULL DEFAULT '',
+  BillingPostalCode text NOT NULL DEFAULT '', BillingPhone text NOT NULL DEFAULT '', IsCancel boolean NOT NULL DEFAULT false);
+CREATE FUNCTION nsf_Order_AddOrder("OrderID" integer, "OrderNumber" text, "UserName" text, "ProductSubtotalFee" numeric, "DiscountFee" numeric,
+  "CouponFee" numeric, "ShippingFee" numeric, "TotalFee" numeric, "OrderStatus" integer, "NeedInvoice" boolean, "InvoiceTitle" text,
+  "ShippingMethodID" integer, "PaymentMethodID" integer, "OrderDate" timestamp, "SendDate" timestamp, "CustomerNote" text, "ShipName" text,
+  "ShipAddress" text, "ShipAddress2" text, "ShipAreaID" text, "ShipArea" text, "ShipCity" text, "ShipState" text, "ShipPostalCode" text,
+  "ShipCountry" text, "ShipPhone" text, "BillingName" text, "BillingCountry" text, "BillingState" text, "BillingCity" text, "BillingArea" text,
+  "BillingAddress" text, "BillingPostalCode" text, "BillingPhone" text, "IsCancel" boolean) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_Order VALUES ("OrderID", "OrderNumber", coalesce("UserName", ''), "ProductSubtotalFee", "DiscountFee", "CouponFee", "ShippingFee",
+    "TotalFee", "OrderStatus", "NeedInvoice", coalesce("InvoiceTitle", ''), "ShippingMethodID", "PaymentMethodID", "OrderDate", "SendDate",
+    coalesce("CustomerNote", ''), coalesce("ShipName", ''), coalesce("ShipAddress", ''), coalesce("ShipAddress2", ''), coalesce("ShipAreaID", ''),
+    coalesce("ShipArea", ''), coalesce("ShipCity", ''), coalesce("ShipState", ''), coalesce("ShipPostalCode", ''), coalesce("ShipCountry", ''),
+    coalesce("ShipPhone", ''), coalesce("BillingName", ''), coalesce("BillingCountry", ''), coalesce("BillingState", ''), coalesce("BillingCity", ''),
+    coalesce("BillingArea", ''), coalesce("BillingAddress", ''), coalesce("BillingPostalCode", ''), coalesce("BillingPhone", ''), "IsCancel") $$;
+CREATE FUNCTION nsf_Order_GetOrder("orderID" text) RETURNS SETOF nsf_Order LANGUAGE sql AS $$
+  SELECT * FROM nsf_Order WHERE OrderID = "orderID"::integer $$;
+CREATE FUNCTION nsf_Order_GetOrderListByPage("pagesize" integer DEFAULT 0, "pageindex" integer DEFAULT 1, "OrderType" boolean DEFAULT true,
+  "SqlWhere" text DEFAULT '', "IsCount" boolean DEFAULT false) RETURNS SETOF nsf_Order LANGUAGE plpgsql AS $$
+DECLARE cond text := coalesce(nullif(trim("SqlWhere"), ''), 'true');
+BEGIN
+  IF "IsCount" THEN
+    RETURN QUERY EXECUTE 'SELECT * FROM jsonb_populate_record(NULL::nsf_Order, jsonb_build_object(''orderid'',
+      (SELECT count(*) FROM nsf_Order WHERE ' || cond || ')))';
+  ELSE
+    RETURN QUERY EXECUTE 'SELECT * FROM nsf_Order WHERE ' || cond || ' ORDER BY OrderID' || CASE WHEN "OrderType" THEN ' DESC' ELSE '' END
+      || ' LIMIT $1 OFFSET $2' USING $1, ($2 - 1) * $1;
+  END IF;
+END $$;
+CREATE FUNCTION nsf_Order_DeleteOrder("OrderID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_OrderDetail WHERE OrderID = "OrderID";
+  DELETE FROM nsf_OrderNote WHERE OrderID = "OrderID";
+  DELETE FROM nsf_Order WHERE OrderID = "OrderID" $$;
+CREATE FUNCTION nsf_Order_UpdateOrderStatus("OrderID" integer, "OrderStatus" integer) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Order SET OrderStatus = "OrderStatus" WHERE OrderID = "OrderID" $$;
+CREATE TABLE nsf_OrderDetail (OrderDetailID integer PRIMARY KEY, OrderID integer NOT NULL, ProductID integer NOT NULL, Quantity integer NOT NULL DEFAULT 1,
+  UnitCost numeric NOT NULL DEFAULT 0, Discount numeric NOT NULL DEFAULT 0, ProductOptions text NOT NULL DEFAULT '');
+CREATE FUNCTION nsf_Order_AddOrderDetail("OrderDetailID" integer, "OrderID" text, "ProductID" text, "Quantity" numeric, "UnitCost" numeric,
+  "Discount" numeric, "ProductOptions" text) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_OrderDetail VALUES ("OrderDetailID", "OrderID"::integer, "ProductID"::integer, "Quantity", "UnitCost", "Discount",
+    coalesce("ProductOptions", '')) $$;
+CREATE FUNCTION nsf_Order_GetOrderDetailList("OrderID" integer) RETURNS TABLE(OrderDetailID integer, OrderID integer, ProductID integer,
+  Quantity integer, UnitCost numeric, Discount numeric, ProductOptions text, ProductName text) LANGUAGE sql AS $$
+  SELECT d.*, coalesce(p.ProductName, '') FROM nsf_OrderDetail d LEFT JOIN nsf_Product p ON p.ProductID = d.ProductID
+  WHERE d.OrderID = "OrderID" ORDER BY d.OrderDetailID $$;
+CREATE TABLE nsf_OrderNote (NoteID integer PRIMARY KEY, OrderID integer NOT NULL, Note text NOT NULL DEFAULT '', OrderStatus integer NOT NULL DEFAULT 0,
+  Date date NOT NULL DEFAULT current_date, Action integer NOT NULL DEFAULT 0);
+CREATE FUNCTION nsf_Order_AddOrderNote("NoteID" integer, "OrderID" integer, "Note" text, "OrderStatus" integer, "Date" date, "Action" integer)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_OrderNote VALUES ("NoteID", "OrderID", coalesce("Note", ''), "OrderStatus", "Date", "Action") $$;
+CREATE FUNCTION nsf_Order_GetOrderNoteList("WhereCondition" text, "OrderByExpression" text) RETURNS SETOF nsf_OrderNote LANGUAGE plpgsql AS $$
+BEGIN
+  RETURN QUERY EXECUTE 'SELECT * FROM nsf_OrderNote WHERE ' || coalesce(nullif(trim("WhereCondition"), ''), 'true')
+    || ' ORDER BY ' || coalesce(nullif(trim("OrderByExpression"), ''), 'NoteID') || ', NoteID';
+END $$;
+
+-- Payment methods. IsValid is an integer, as PaymentController's own SQL writes it.
+CREATE TABLE nsf_PaymentMethod (PaymentMethodID integer PRIMARY KEY, PaymentGateway integer NOT NULL DEFAULT 0, PaymentMethodName text NOT NULL DEFAULT '',
+  MerchantID text NOT NULL DEFAULT '', MerchantKey text NOT NULL DEFAULT '', Currency text NOT NULL DEFAULT '', Button integer NOT NULL DEFAULT 0,
+  IsValid integer NOT NULL DEFAULT 1, ItemOrder integer NOT NULL DEFAULT 0, Description text NOT NULL DEFAULT '', Expressions text NOT NULL DEFAULT '');
+CREATE FUNCTION nsf_Payment_GetPaymentMethodList("strWhere" text DEFAULT '') RETURNS SETOF nsf_PaymentMethod LANGUAGE plpgsql AS $$
+BEGIN
+  RETURN QUERY EXECUTE 'SELECT * FROM nsf_PaymentMethod WHERE ' || coalesce(nullif(trim("strWhere"), ''), 'true') || ' ORDER BY ItemOrder, PaymentMethodID';
+END $$;
+CREATE FUNCTION nsf_Payment_GetPaymentMethod("PaymentMethodID" integer DEFAULT NULL, "PaymentGateway" integer DEFAULT NULL)
+  RETURNS SETOF nsf_PaymentMethod LANGUAGE sql AS $$
+  SELECT * FROM nsf_PaymentMethod WHERE PaymentMethodID = "PaymentMethodID" OR PaymentGateway = "PaymentGateway" ORDER BY IsValid DESC, PaymentMethodID $$;
+CREATE FUNCTION nsf_Payment_AddPaymentMethod("PaymentMethodID" integer, "PaymentGateway" integer, "paymentMethodName" text, "MerchantID" text,
+  "MerchantKey" text, "Currency" text, "Button" integer, "IsValid" boolean, "Description" text, "Expressions" text) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_PaymentMethod VALUES ("PaymentMethodID", "PaymentGateway", "paymentMethodName", coalesce("MerchantID", ''), coalesce("MerchantKey", ''),
+    coalesce("Currency", ''), "Button", "IsValid"::integer, 0, coalesce("Description", ''), coalesce("Expressions", '')) $$;
+CREATE FUNCTION nsf_Payment_UpdatePaymentMethod("PaymentMethodID" integer, "PaymentGateway" integer, "paymentMethodName" text, "MerchantID" text,
+  "MerchantKey" text, "Currency" text, "Button" integer, "IsValid" boolean, "Description" text, "Expressions" text) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_PaymentMethod SET PaymentGateway = "PaymentGateway", PaymentMethodName = "paymentMethodName", MerchantID = coalesce("MerchantID", ''),
+    MerchantKey = coalesce("MerchantKey", ''), Currency = coalesce("Currency", ''), Button = "Button", IsValid = "IsValid"::integer,
+    Description = coalesce("Description", ''), Expressions = coalesce("Expressions", '') WHERE PaymentMethodID = "PaymentMethodID" $$;
+
+-- Coupons
+CREATE TABLE nsf_Coupon (CouponID integer PRIMARY KEY, Coupon text NOT NULL DEFAULT '', Discount numeric NOT NULL DEFAULT 0, CouponType integer NOT NULL DEFAULT 0,
+  Amount numeric NOT NULL DEFAULT 0, CategoryID integer NOT NULL DEFAULT 0, ProductID integer NOT NULL DEFAULT 0, Times integer NOT NULL DEFAULT 0,
+  TimesUsed integer NOT NULL DEFAULT 0, StartDate date NOT NULL DEFAULT current_date, ExpireDate date NOT NULL DEFAULT current_date,
+  Status integer NOT NULL DEFAULT 0, WithSubCat boolean NOT NULL DEFAULT false);
+CREATE FUNCTION nsf_Coupon_AddCoupon("CouponID" integer, "Amount" numeric, "CategoryID" integer, "Coupon" text, "CouponType" integer, "Discount" numeric,
+  "ExpireDate" date, "ProductID" integer, "StartDate" date, "Status" integer, "Times" integer, "TimesUsed" integer, "WithSubCat" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_Coupon VALUES ("CouponID", coalesce("Coupon", ''), "Discount", "CouponType", "Amount", "CategoryID", "ProductID", "Times", "TimesUsed",
+    "StartDate", "ExpireDate", "Status", "WithSubCat") $$;
+-- UpdateCoupon sends the new status under the name CouponName.
+CREATE FUNCTION nsf_Coupon_UpdateCoupon("CouponID" integer, "CouponName" integer) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Coupon SET Status = "CouponName" WHERE CouponID = "CouponID" $$;
+CREATE FUNCTION nsf_Coupon_DeleteCoupon("CouponID" integer) RETURNS void LANGUAGE sql AS $$ DELETE FROM nsf_Coupon WHERE CouponID = "CouponID" $$;
+CREATE FUNCTION nsf_Coupon_GetCouponList() RETURNS SETOF nsf_Coupon LANGUAGE sql AS $$ SELECT * FROM nsf_Coupon ORDER BY CouponID $$;
+
+-- Shipping: regions, methods (region and payment ids kept as ",3,5,"), fee formulas and their links to regions.
+CREATE TABLE nsf_ShippingRegion (ShippingRegionID integer PRIMARY KEY, Name text NOT NULL DEFAULT '', RegionDescription text NOT NULL DEFAULT '',
+  IsValid boolean NOT NULL DEFAULT true);
+CREATE FUNCTION nsf_Shipping_GetShippingRegionList() RETURNS SETOF nsf_ShippingRegion LANGUAGE sql AS $$
+  SELECT * FROM nsf_ShippingRegion ORDER BY ShippingRegionID $$;
+CREATE FUNCTION nsf_Shipping_GetShippingRegion("ShippingRegionID" integer) RETURNS SETOF nsf_ShippingRegion LANGUAGE sql AS $$
+  SELECT * FROM nsf_ShippingRegion WHERE ShippingRegionID = "ShippingRegionID" $$;
+CREATE FUNCTION nsf_Shipping_AddShippingRegion("ShippingRegionID" integer, "Name" text, "RegionDescription" text, "IsValid" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_ShippingRegion VALUES ("ShippingRegionID", "Name", coalesce("RegionDescription", ''), "IsValid") $$;
+CREATE FUNCTION nsf_Shipping_UpdateShippingRegion("ShippingRegionID" integer, "Name" text, "RegionDescription" text, "IsValid" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_ShippingRegion SET Name = "Name", RegionDescription = coalesce("RegionDescription", ''), IsValid = "IsValid"
+  WHERE ShippingRegionID = "ShippingRegionID" $$;
+CREATE FUNCTION nsf_Shipping_UpdateShippingRegionQuick("ShippingRegionID" integer, "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_ShippingRegion SET IsValid = "IsValid" WHERE ShippingRegionID = "ShippingRegionID" $$;
+CREATE FUNCTION nsf_Shipping_DeleteShippingRegion("ShippingRegionID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_ShippingRegion WHERE ShippingRegionID = "ShippingRegionID" $$;
+CREATE TABLE nsf_ShippingMethod (ShippingMethodID integer PRIMARY KEY, ShippingMethodName text NOT NULL DEFAULT '', ShippingRegionIDs text NOT NULL DEFAULT '',
+  PaymentMethodIDs text NOT NULL DEFAULT '', ShippingPrice numeric NOT NULL DEFAULT 0, ShippingMethodDescription text NOT NULL DEFAULT '',
+  ShippingMethodFeeType integer NOT NULL DEFAULT 0, IsInsurance boolean NOT NULL DEFAULT false, IsValid boolean NOT NULL DEFAULT true,
+  ItemOrder integer NOT NULL DEFAULT 0, InsuranceFeeRate numeric NOT NULL DEFAULT 0, MiniInsuranceFee numeric NOT NULL DEFAULT 0,
+  ShippingType integer NOT NULL DEFAULT 0);
+-- ShippingRegionID, when given, is a LIKE pattern on the region ids ("%12%").
+CREATE FUNCTION nsf_Shipping_GetShippingMethodList("ShippingRegionID" text DEFAULT NULL) RETURNS SETOF nsf_ShippingMethod LANGUAGE sql AS $$
+  SELECT * FROM nsf_ShippingMethod WHERE "ShippingRegionID" IS NULL OR ShippingRegionIDs LIKE "ShippingRegionID" ORDER BY ItemOrder, ShippingMethodID $$;
+CREATE FUNCTION nsf_Shipping_GetShippingMethod("ShippingMethodID" integer) RETURNS SETOF nsf_ShippingMethod LANGUAGE sql AS $$
+  SELECT * FROM nsf_ShippingMethod WHERE ShippingMethodID = "ShippingMethodID" $$;
+CREATE FUNCTION nsf_Shipping_AddShippingMethod("ShippingMethodID" integer, "ShippingMethodName" text, "ShippingRegionIDs" text, "PaymentMethodIDs" text,
+  "ShippingPrice" numeric, "ShippingMethodDescription" text, "ShippingMethodFeeType" integer, "IsInsurance" boolean, "IsValid" boolean,
+  "ItemOrder" integer, "InsuranceFeeRate" numeric, "MiniInsuranceFee" numeric, "ShippingType" integer) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_ShippingMethod VALUES ("ShippingMethodID", "ShippingMethodName", coalesce("ShippingRegionIDs", ''), coalesce("PaymentMethodIDs", ''),
+    "ShippingPrice", coalesce("ShippingMethodDescription", ''), "ShippingMethodFeeType", "IsInsurance", "IsValid", "ItemOrder", "InsuranceFeeRate",
+    "MiniInsuranceFee", "ShippingType") $$;
+CREATE FUNCTION nsf_Shipping_UpdateShippingMethod("ShippingMethodID" integer, "ShippingMethodName" text, "ShippingRegionIDs" text,
+  "PaymentMethodIDs" text, "ShippingPrice" numeric, "ShippingMethodDescription" text, "ShippingMethodFeeType" integer, "IsInsurance" boolean,
+  "IsValid" boolean, "ItemOrder" integer, "InsuranceFeeRate" numeric, "MiniInsuranceFee" numeric, "ShippingType" integer) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_ShippingMethod SET ShippingMethodName = "ShippingMethodName", ShippingRegionIDs = coalesce("ShippingRegionIDs", ''),
+    PaymentMethodIDs = coalesce("PaymentMethodIDs", ''), ShippingPrice = "ShippingPrice", ShippingMethodDescription = coalesce("ShippingMethodDescription", ''),
+    ShippingMethodFeeType = "ShippingMethodFeeType", IsInsurance = "IsInsurance", IsValid = "IsValid", ItemOrder = "ItemOrder",
+    InsuranceFeeRate = "InsuranceFeeRate", MiniInsuranceFee = "MiniInsuranceFee", ShippingType = "ShippingType" WHERE ShippingMethodID = "ShippingMethodID" $$;
+CREATE FUNCTION nsf_Shipping_UpdateShippingMethodQuick("ShippingMethodID" integer, "IsValid" boolean, "ItemOrder" integer) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_ShippingMethod SET IsValid = "IsValid", ItemOrder = "ItemOrder" WHERE ShippingMethodID = "ShippingMethodID" $$;
+CREATE FUNCTION nsf_Shipping_DeleteShippingMethod("ShippingMethodID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_ShippingRegionExpressions WHERE ShippingMethodID = "ShippingMethodID";
+  DELETE FROM nsf_ShippingMethod WHERE ShippingMethodID = "ShippingMethodID" $$;
+CREATE TABLE nsf_ShippingExpressions (ShippingExpressionsID integer PRIMARY KEY, ExpressionsDescription text NOT NULL DEFAULT '',
+  Expressions text NOT NULL DEFAULT '', IsValid boolean NOT NULL DEFAULT true);
+CREATE FUNCTION nsf_Shipping_GetShippingExpressionsList() RETURNS SETOF nsf_ShippingExpressions LANGUAGE sql AS $$
+  SELECT * FROM nsf_ShippingExpressions ORDER BY ShippingExpressionsID $$;
+CREATE FUNCTION nsf_Shipping_GetShippingExpressions("ShippingExpressionsID" integer) RETURNS SETOF nsf_ShippingExpressions LANGUAGE sql AS $$
+  SELECT * FROM nsf_ShippingExpressions WHERE ShippingExpressionsID = "ShippingExpressionsID" $$;
+CREATE FUNCTION nsf_Shipping_AddShippingExpressions("ShippingExpressionsID" integer, "ExpressionsDescription" text, "Expressions" text, "IsValid" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_ShippingExpressions VALUES ("ShippingExpressionsID", coalesce("ExpressionsDescription", ''), coalesce("Expressions", ''), "IsValid") $$;
+CREATE FUNCTION nsf_Shipping_UpdateShippingExpressions("ShippingExpressionsID" integer, "ExpressionsDescription" text, "Expressions" text,
+  "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_ShippingExpressions SET ExpressionsDescription = coalesce("ExpressionsDescription", ''), Expressions = coalesce("Expressions", ''),
+    IsValid = "IsValid" WHERE ShippingExpressionsID = "ShippingExpressionsID" $$;
+CREATE FUNCTION nsf_Shipping_UpdateShippingExpressionsQuick("ShippingExpressionsID" integer, "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_ShippingExpressions SET IsValid = "IsValid" WHERE ShippingExpressionsID = "ShippingExpressionsID" $$;
+CREATE FUNCTION nsf_Shipping_DeleteShippingExpressions("ShippingExpressionsID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_ShippingExpressions WHERE ShippingExpressionsID = "ShippingExpressionsID" $$;
+CREATE TABLE nsf_ShippingRegionExpressions (ShippingMethodID integer NOT NULL, ShippingRegionID integer NOT NULL, ShippingExpressionsID integer NOT NULL,
+  PRIMARY KEY (ShippingMethodID, ShippingRegionID));
+CREATE FUNCTION nsf_Shipping_AddShippingRegionExpressions("ShippingMethodID" integer, "ShippingRegionID" integer, "ShippingExpressionsID" integer)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_ShippingRegionExpressions VALUES ("ShippingMethodID", "ShippingRegionID", "ShippingExpressionsID") $$;
+CREATE FUNCTION nsf_Shipping_DeleteShippingRegionExpressions("ShippingMethodID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_ShippingRegionExpressions WHERE ShippingMethodID = "ShippingMethodID" $$;
+CREATE FUNCTION nsf_Shipping_GetShippingRegionExpressionsList("ShippingMethodID" integer) RETURNS SETOF nsf_ShippingRegionExpressions LANGUAGE sql AS $$
+  SELECT * FROM nsf_ShippingRegionExpressions WHERE ShippingMethodID = "ShippingMethodID" ORDER BY ShippingRegionID $$;
+
+-- Special offers: an offer is available while Status = 0, it is valid and today lies within its dates.
+CREATE TABLE nsf_SpecialOffer (OfferID integer PRIMARY KEY, Title text NOT NULL DEFAULT '', ConditionType integer NOT NULL DEFAULT 0,
+  BonusType integer NOT NULL DEFAULT 0, ShortPromoImage text NOT NULL DEFAULT '', ShortPromoText text NOT NULL DEFAULT '',
+  Detailedpromo text NOT NULL DEFAULT '', IsValid boolean NOT NULL DEFAULT true, IsDisplayShortPromo boolean NOT NULL DEFAULT false,
+  StartDate date, EndDate date, Status integer NOT NULL DEFAULT 0, CouponID integer NOT NULL DEFAULT 0);
+CREATE FUNCTION nsf_f_GetAvailableOfferID() RETURNS TABLE(OfferID integer) LANGUAGE sql AS $$
+  SELECT o.OfferID FROM nsf_SpecialOffer o WHERE o.Status = 0 AND o.IsValid AND coalesce(o.StartDate, current_date) <= current_date
+    AND coalesce(o.EndDate, current_date) >= current_date $$;
+CREATE FUNCTION nsf_SpecialOffer_GetNSpecialOffer() RETURNS integer LANGUAGE sql AS $$ SELECT count(*)::integer FROM nsf_SpecialOffer $$;
+CREATE FUNCTION nsf_SpecialOffer_AddSpecialOffer("OfferID" integer, "Title" text) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_SpecialOffer (OfferID, Title) VALUES ("OfferID", "Title") $$;
+CREATE FUNCTION nsf_SpecialOffer_GetSpecialOffer("OfferID" integer) RETURNS SETOF nsf_SpecialOffer LANGUAGE sql AS $$
+  SELECT * FROM nsf_SpecialOffer WHERE OfferID = "OfferID" $$;
+CREATE FUNCTION nsf_SpecialOffer_GetSpecialOfferList("WhereString" text DEFAULT '', "Top" integer DEFAULT 0) RETURNS SETOF nsf_SpecialOffer
+  LANGUAGE plpgsql AS $$
+BEGIN
+  RETURN QUERY EXECUTE 'SELECT * FROM nsf_SpecialOffer WHERE ' || coalesce(nullif(trim("WhereString"), ''), 'true') || ' ORDER BY OfferID'
+    || CASE WHEN "Top" > 0 THEN ' LIMIT ' || "Top" ELSE '' END;
+END $$;
+CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialType("OfferID" integer, "ConditionType" integer DEFAULT NULL, "BonusType" integer DEFAULT NULL)
+  RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_SpecialOffer SET ConditionType = coalesce("ConditionType", ConditionType), BonusType = coalesce("BonusType", BonusType)
+  WHERE OfferID = "OfferID" $$;
+-- Switches the offer between available (0) and unavailable (1).
+CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialStatus("OfferID" integer) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_SpecialOffer SET Status = CASE WHEN Status = 0 THEN 1 ELSE 0 END WHERE OfferID = "OfferID" $$;
+CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialOfferPromo("OfferID" integer, "ShortPromoImage" text, "ShortPromoText" text, "DetailedPromo" text)
+  RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_SpecialOffer SET ShortPromoImage = "ShortPromoImage", ShortPromoText = "ShortPromoText", Detailedpromo = "DetailedPromo"
+  WHERE OfferID = "OfferID" $$;
+-- A date left out keeps its value.
+CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialOffer("OfferID" integer, "IsValid" boolean, "Title" text, "IsDisplayShortPromo" boolean,
+  "StartDate" date DEFAULT NULL, "EndDate" date DEFAULT NULL) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_SpecialOffer SET IsValid = "IsValid", Title = "Title", IsDisplayShortPromo = "IsDisplayShortPromo",
+    StartDate = coalesce("StartDate", StartDate), EndDate = coalesce("EndDate", EndDate) WHERE OfferID = "OfferID" $$;
+CREATE FUNCTION nsf_SpecialOffer_DeleteSpecialOffer("OfferID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_SpecialOfferProducts WHERE OfferID = "OfferID";
+  DELETE FROM nsf_SpecialOfferBonusPrice WHERE OfferID = "OfferID";
+  DELETE FROM nsf_SpecialOfferAmount WHERE OfferID = "OfferID";
+  DELETE FROM nsf_SpecialOffer WHERE OfferID = "OfferID" $$;
+CREATE TABLE nsf_SpecialOfferProducts (ID serial PRIMARY KEY, OfferID integer NOT NULL, ProductID integer NOT NULL DEFAULT 0,
+  CategoryID integer NOT NULL DEFAULT 0, Type text NOT NULL DEFAULT '', Quantity integer NOT NULL DEFAULT 0, Type2 integer NOT NULL DEFAULT 0);
+CREATE FUNCTION nsf_SpecialOffer_GetSpecialOfferProductsList("OfferID" integer, "Type" text, "Type2" integer)
+  RETURNS TABLE(ID integer, OfferID integer, ProductID integer, CategoryID integer, Type text, Quantity integer, Type2 integer, ProductName text,
+  CategoryName text) LANGUAGE sql AS $$
+  SELECT s.*, coalesce(p.ProductName, ''), coalesce(c.CategoryName, '') FROM nsf_SpecialOfferProducts s
+  LEFT JOIN nsf_Product p ON p.ProductID = s.ProductID LEFT JOIN nsf_Category c ON c.CategoryID = s.CategoryID
+  WHERE s.OfferID = "OfferID" AND s.Type = "Type" AND s.Type2 = "Type2" ORDER BY s.ID $$;
+CREATE FUNCTION nsf_SpecialOffer_AddSpecialOffersProducts("OfferID" integer, "ProductID" integer, "CategoryID" integer, "Type" text,
+  "Quantity" integer, "Type2" integer) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_SpecialOfferProducts (OfferID, ProductID, CategoryID, Type, Quantity, Type2)
+  VALUES ("OfferID", "ProductID", "CategoryID", "Type", "Quantity", "Type2") $$;
+CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialOfferProducts("OfferID" integer, "ProductID" integer, "CategoryID" integer, "Type" text,
+  "Quantity" integer, "Type2" integer) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_SpecialOfferProducts SET Quantity = "Quantity" WHERE OfferID = "OfferID" AND ProductID = "ProductID" AND CategoryID = "CategoryID"
+    AND Type = "Type" AND Type2 = "Type2" $$;
+CREATE FUNCTION nsf_SpecialOffer_DeleteSpecialOfferProducts("OfferID" integer, "ProductID" integer, "CategoryID" integer, "Type" text,
+  "Type2" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_SpecialOfferProducts WHERE OfferID = "OfferID" AND ProductID = "ProductID" AND CategoryID = "CategoryID"
+    AND Type = "Type" AND Type2 = "Type2" $$;
+CREATE TABLE nsf_SpecialOfferBonusPrice (OfferID integer NOT NULL, ProductID integer NOT NULL, BounsType integer NOT NULL DEFAULT 0,
+  AdjustPrice numeric NOT NULL DEFAULT 0, PRIMARY KEY (OfferID, ProductID));
+CREATE FUNCTION nsf_SpecialOffer_GetSpecailOffersBonusPriceList("OfferID" integer) RETURNS TABLE(OfferID integer, ProductID integer,
+  BounsType integer, AdjustPrice numeric, ProductName text, Price numeric) LANGUAGE sql AS $$
+  SELECT b.*, p.ProductName, p.Price FROM nsf_SpecialOfferBonusPrice b JOIN nsf_Product p ON p.ProductID = b.ProductID
+  WHERE b.OfferID = "OfferID" ORDER BY b.ProductID $$;
+CREATE FUNCTION nsf_SpecialOffer_AddSpecailOffersBonusPrice("OfferID" integer, "ProductID" integer, "BounsType" integer, "AdjustPrice" numeric)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_SpecialOfferBonusPrice VALUES ("OfferID", "ProductID", "BounsType", "AdjustPrice") $$;
+CREATE FUNCTION nsf_SpecialOffer_UpdateSpecailOffersBonusPrice("OfferID" integer, "ProductID" integer, "BounsType" integer, "AdjustPrice" numeric)
+  RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_SpecialOfferBonusPrice SET BounsType = "BounsType", AdjustPrice = "AdjustPrice" WHERE OfferID = "OfferID" AND ProductID = "ProductID" $$;
+CREATE FUNCTION nsf_SpecialOffer_DeleteSpecailOffersBonusPrice("OfferID" integer, "ProductID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_SpecialOfferBonusPrice WHERE OfferID = "OfferID" AND ProductID = "ProductID" $$;
+-- The order amount band of an offer: one row for each offer, Type and Type2; saving again replaces it.
+CREATE TABLE nsf_SpecialOfferAmount (OfferID integer NOT NULL, MinAmount numeric NOT NULL DEFAULT 0, MaxAomount numeric NOT NULL DEFAULT 0,
+  DisCountType integer NOT NULL DEFAULT 0, DiscountExceed numeric NOT NULL DEFAULT 0, Type text NOT NULL DEFAULT '', Type2 integer NOT NULL DEFAULT 0,
+  PRIMARY KEY (OfferID, Type, Type2));
+CREATE FUNCTION nsf_SpecialOffer_AddSpecialOffersAmount("OfferID" integer, "MinAmount" money, "MaxAomount" numeric, "DisCountType" integer,
+  "DiscountExceed" numeric, "Type" text, "Type2" integer) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_SpecialOfferAmount VALUES ("OfferID", "MinAmount"::numeric, "MaxAomount", "DisCountType", "DiscountExceed", "Type", "Type2")
+  ON CONFLICT (OfferID, Type, Type2) DO UPDATE SET MinAmount = EXCLUDED.MinAmount, MaxAomount = EXCLUDED.MaxAomount,
+    DisCountType = EXCLUDED.DisCountType, DiscountExceed = EXCLUDED.DiscountExceed $$;
+CREATE FUNCTION nsf_SpecialOffer_GetSpecialOffersAmount("OfferID" integer, "Type" text, "Type2" integer) RETURNS SETOF nsf_SpecialOfferAmount
+  LANGUAGE sql AS $$
+  SELECT * FROM nsf_SpecialOfferAmount WHERE OfferID = "OfferID" AND Type = "Type" AND Type2 = "Type2" $$;
+-- Available offers whose amount band holds MiniAmount.
+CREATE FUNCTION nsf_SpecialOffer_GetAvailableSpecialOfferAmountList("MiniAmount" numeric) RETURNS TABLE(OfferID integer) LANGUAGE sql AS $$
+  SELECT DISTINCT a.OfferID FROM nsf_SpecialOfferAmount a JOIN nsf_f_GetAvailableOfferID() o ON o.OfferID = a.OfferID
+  WHERE "MiniAmount" BETWEEN a.MinAmount AND a.MaxAomount ORDER BY a.OfferID $$;
+-- Available offers that name the category or the product.
+CREATE FUNCTION nsf_SpecialOffer_GetAvailableSpecialOfferProdutsList("CategoryID" integer DEFAULT NULL, "ProductID" integer DEFAULT NULL)
+  RETURNS TABLE(OfferID integer) LANGUAGE sql AS $$
+  SELECT DISTINCT s.OfferID FROM nsf_SpecialOfferProducts s JOIN nsf_f_GetAvailableOfferID() o ON o.OfferID = s.OfferID
+  WHERE s.CategoryID = "CategoryID" OR s.ProductID = "ProductID" ORDER BY s.OfferID $$;

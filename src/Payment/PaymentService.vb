@@ -21,6 +21,7 @@ Namespace Payment
 				Case PaymentGateway.gwBank
 					_Payment = New pmChinaBank
 				Case PaymentGateway.gwCash
+					_Payment = New pmOffline
 				Case PaymentGateway.gwPayPal
 					_Payment = New pmPaypalCN
 			End Select

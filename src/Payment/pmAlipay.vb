@@ -52,6 +52,10 @@ Public Class pmAlipay
         If (mysign = Md5 And veryfy_result = "true") Then
             ' 自己的处理过程
             Dim transactionInfo As New Order.OrderTransactionInfo()
+            transactionInfo.Amount = CDec(total_fee)
+            transactionInfo.OrderNumber = sn
+            transactionInfo.PaymentTypeID = PaymentGateway.gwAlipay
+            transactionInfo.TransactionDate = CDate(payDateStr)
 
             Return transactionInfo
         Else
@@ -143,7 +147,7 @@ Public Class pmAlipay
         ' 交易密钥,和md5加密在一起 ** 需要修改 **
         Dim key As String = payInfo.MerchantKey
         ' 异步通知地址
-        Dim notifyUrl As String = Utility.GetSiteRoot() & "/PaymetRecive.aspx?PayType=" & [Enum].GetName(GetType(PaymentGateway), payInfo.PaymentGateway)
+        Dim notifyUrl As String = Utility.GetSiteRoot() & "/PaymetRecive.aspx?PayType=" & CInt(payInfo.PaymentGateway).ToString
 
         ' 建立请求 (先生成一个url, 然后修订url) 
         Dim rg() As String = {"service=" & service, "partner=" & partner, "subject=" & subject, "body=" & body, _

@@ -157,7 +157,7 @@ Namespace Shipping
     If _shippingregionids.Length = 0 Then
      Return Nothing
     End If
-    Dim tmplist As String = _shippingregionids.Substring(1, _shippingregionids.Length - 1)
+    Dim tmplist As String = _shippingregionids.Substring(1, _shippingregionids.Length - 2)
     Return tmplist.Split(New Char() {","c})
    End Get
    Set(value As String())
