@@ -602,3 +602,128 @@ CREATE FUNCTION nsf_SpecialOffer_GetAvailableSpecialOfferProdutsList("CategoryID
   RETURNS TABLE(OfferID integer) LANGUAGE sql AS $$
   SELECT DISTINCT s.OfferID FROM nsf_SpecialOfferProducts s JOIN nsf_f_GetAvailableOfferID() o ON o.OfferID = s.OfferID
   WHERE s.CategoryID = "CategoryID" OR s.ProductID = "ProductID" ORDER BY s.OfferID $$;
+
+-- Addresses: a user's address book with one default address.
+CREATE TABLE nsf_Address (AddressID integer PRIMARY KEY, UserName text NOT NULL DEFAULT '', FirstName text NOT NULL DEFAULT '', LastName text NOT NULL DEFAULT '',
+  Address1 text NOT NULL DEFAULT '', Address2 text NOT NULL DEFAULT '', Area text NOT NULL DEFAULT '', AreaID text NOT NULL DEFAULT '',
+  City text NOT NULL DEFAULT '', Province text NOT NULL DEFAULT '', Zip text NOT NULL DEFAULT '', Country text NOT NULL DEFAULT '',
+  Phone text NOT NULL DEFAULT '', MobilePhone text NOT NULL DEFAULT '', IsDefault boolean NOT NULL DEFAULT false);
+CREATE FUNCTION nsf_Address_GetAddressList("UserName" text) RETURNS SETOF nsf_Address LANGUAGE sql AS $$
+  SELECT * FROM nsf_Address WHERE UserName = "UserName" ORDER BY IsDefault DESC, AddressID $$;
+CREATE FUNCTION nsf_Address_GetAddress("AddressID" integer) RETURNS SETOF nsf_Address LANGUAGE sql AS $$
+  SELECT * FROM nsf_Address WHERE AddressID = "AddressID" $$;
+CREATE FUNCTION nsf_Address_AddAddress("AddressID" integer, "UserName" text, "FirstName" text, "LastName" text, "Address1" text, "Address2" text,
+  "Area" text, "AreaID" text, "City" text, "Province" text, "Zip" text, "Country" text, "Phone" text, "MobilePhone" text, "IsDefault" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_Address VALUES ("AddressID", "UserName", coalesce("FirstName", ''), coalesce("LastName", ''), coalesce("Address1", ''),
+    coalesce("Address2", ''), coalesce("Area", ''), coalesce("AreaID", ''), coalesce("City", ''), coalesce("Province", ''), coalesce("Zip", ''),
+    coalesce("Country", ''), coalesce("Phone", ''), coalesce("MobilePhone", ''), "IsDefault") $$;
+CREATE FUNCTION nsf_Address_UpdateAddress("AddressID" integer, "FirstName" text, "LastName" text, "Address1" text, "Address2" text, "Area" text,
+  "AreaID" text, "City" text, "Province" text, "Zip" text, "Country" text, "Phone" text, "MobilePhone" text, "IsDefault" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Address SET FirstName = coalesce("FirstName", ''), LastName = coalesce("LastName", ''), Address1 = coalesce("Address1", ''),
+    Address2 = coalesce("Address2", ''), Area = coalesce("Area", ''), AreaID = coalesce("AreaID", ''), City = coalesce("City", ''),
+    Province = coalesce("Province", ''), Zip = coalesce("Zip", ''), Country = coalesce("Country", ''), Phone = coalesce("Phone", ''),
+    MobilePhone = coalesce("MobilePhone", ''), IsDefault = "IsDefault" WHERE AddressID = "AddressID" $$;
+CREATE FUNCTION nsf_Address_DeleteAddress("AddressID" integer) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM nsf_Address WHERE AddressID = "AddressID" $$;
+CREATE FUNCTION nsf_Address_SetDefaultAddress("AddressID" integer, "UserName" text) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Address SET IsDefault = (AddressID = "AddressID") WHERE UserName = "UserName" $$;
+-- Areas, read by AreaController's own SQL; father holds the id of the province or city above.
+CREATE TABLE nsf_province (ProvinceID text PRIMARY KEY, Province text NOT NULL DEFAULT '');
+CREATE TABLE nsf_city (CityID text PRIMARY KEY, City text NOT NULL DEFAULT '', father text NOT NULL DEFAULT '');
+CREATE TABLE nsf_Area (AreaID text PRIMARY KEY, Area text NOT NULL DEFAULT '', father text NOT NULL DEFAULT '');
+
+-- Users (UserType 1 is an administrator).
+CREATE TABLE nsf_User (UserID serial PRIMARY KEY, UserName text NOT NULL UNIQUE, UserType integer NOT NULL DEFAULT 0, Title text NOT NULL DEFAULT '',
+  ShipName text NOT NULL DEFAULT '', ShipCountry text NOT NULL DEFAULT '', ShipState text NOT NULL DEFAULT '', ShipCity text NOT NULL DEFAULT '',
+  ShipAddress text NOT NULL DEFAULT '', ShipPostalcode text NOT NULL DEFAULT '', ShipPhone text NOT NULL DEFAULT '', BillingName text NOT NULL DEFAULT '',
+  BillingCountry text NOT NULL DEFAULT '', BillingState text NOT NULL DEFAULT '', BillingCity text NOT NULL DEFAULT '',
+  BillingAddress text NOT NULL DEFAULT '', BillingPostalCode text NOT NULL DEFAULT '', BillingPhone text NOT NULL DEFAULT '',
+  Email text NOT NULL DEFAULT '', QQ text NOT NULL DEFAULT '', MSN text NOT NULL DEFAULT '', MobilePhone text NOT NULL DEFAULT '');
+-- The new UserID comes back in the column userid, which fills the output parameter.
+CREATE FUNCTION nsf_User_AddUser("usertype" integer, "username" text, "title" text, "shipname" text, "shipcounTry" text, "shipstate" text,
+  "shipcity" text, "shipaddress" text, "shippostalcode" text, "shipphone" text, "billingname" text, "billingcounTry" text, "billingstate" text,
+  "billingcity" text, "billingaddress" text, "billingpostalcode" text, "billingphone" text, "email" text, "qq" text, "msn" text, "mobilephone" text)
+  RETURNS TABLE(userid integer) LANGUAGE sql AS $$
+  INSERT INTO nsf_User (UserType, UserName, Title, ShipName, ShipCountry, ShipState, ShipCity, ShipAddress, ShipPostalcode, ShipPhone, BillingName,
+    BillingCountry, BillingState, BillingCity, BillingAddress, BillingPostalCode, BillingPhone, Email, QQ, MSN, MobilePhone)
+  VALUES ($1, $2, coalesce($3, ''), coalesce($4, ''), coalesce($5, ''), coalesce($6, ''), coalesce($7, ''), coalesce($8, ''), coalesce($9, ''),
+    coalesce($10, ''), coalesce($11, ''), coalesce($12, ''), coalesce($13, ''), coalesce($14, ''), coalesce($15, ''), coalesce($16, ''),
+    coalesce($17, ''), coalesce($18, ''), coalesce($19, ''), coalesce($20, ''), coalesce($21, '')) RETURNING nsf_User.UserID $$;
+CREATE FUNCTION nsf_User_UpdateUser("UserName" text, "UserType" text, "Title" text, "ShipName" text, "ShipCountry" text, "ShipState" text,
+  "ShipCity" text, "ShipAddress" text, "ShipPostalcode" text, "ShipPhone" text, "BillingName" text, "BillingCountry" text, "BillingState" text,
+  "BillingCity" text, "BillingAddress" text, "BillingPostalCode" text, "BillingPhone" text, "Email" text, "QQ" text, "MSN" text, "MobilePhone" text)
+  RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_User SET UserType = "UserType"::integer, Title = coalesce("Title", ''), ShipName = coalesce("ShipName", ''),
+    ShipCountry = coalesce("ShipCountry", ''), ShipState = coalesce("ShipState", ''), ShipCity = coalesce("ShipCity", ''),
+    ShipAddress = coalesce("ShipAddress", ''), ShipPostalcode = coalesce("ShipPostalcode", ''), ShipPhone = coalesce("ShipPhone", ''),
+    BillingName = coalesce("BillingName", ''), BillingCountry = coalesce("BillingCountry", ''), BillingState = coalesce("BillingState", ''),
+    BillingCity = coalesce("BillingCity", ''), BillingAddress = coalesce("BillingAddress", ''), BillingPostalCode = coalesce("BillingPostalCode", ''),
+    BillingPhone = coalesce("BillingPhone", ''), Email = coalesce("Email", ''), QQ = coalesce("QQ", ''), MSN = coalesce("MSN", ''),
+    MobilePhone = coalesce("MobilePhone", '') WHERE UserName = "UserName" $$;
+CREATE FUNCTION nsf_User_DeleteUser("UserId" integer) RETURNS void LANGUAGE sql AS $$ DELETE FROM nsf_User WHERE UserID = "UserId" $$;
+CREATE FUNCTION nsf_User_GetUser("UserID" integer) RETURNS SETOF nsf_User LANGUAGE sql AS $$ SELECT * FROM nsf_User WHERE UserID = "UserID" $$;
+CREATE FUNCTION nsf_User_GetUserName("UserID" integer) RETURNS text LANGUAGE sql AS $$ SELECT UserName FROM nsf_User WHERE UserID = "UserID" $$;
+CREATE FUNCTION nsf_User_GetUserByUserName("Username" text) RETURNS SETOF nsf_User LANGUAGE sql AS $$
+  SELECT * FROM nsf_User WHERE UserName = "Username" $$;
+CREATE FUNCTION nsf_User_GetAdmin() RETURNS SETOF nsf_User LANGUAGE sql AS $$ SELECT * FROM nsf_User WHERE UserType = 1 ORDER BY UserID $$;
+CREATE FUNCTION nsf_User_GetUserListByPage("pagesize" integer, "pageindex" integer, "OrderType" boolean, "SqlWhere" text DEFAULT '')
+  RETURNS SETOF nsf_User LANGUAGE plpgsql AS $$
+BEGIN
+  RETURN QUERY EXECUTE 'SELECT * FROM nsf_User WHERE ' || coalesce(nullif(trim("SqlWhere"), ''), 'true') || ' ORDER BY UserID'
+    || CASE WHEN "OrderType" THEN ' DESC' ELSE '' END || ' LIMIT $1 OFFSET $2' USING $1, ($2 - 1) * $1;
+END $$;
+
+-- Want-buy requests (拍购, 代购) with their own order status.
+CREATE TABLE nsf_WantBuy (WantBuyID integer PRIMARY KEY, ProductName text NOT NULL DEFAULT '', URL text NOT NULL DEFAULT '', Feature text NOT NULL DEFAULT '',
+  Comment text NOT NULL DEFAULT '', Type integer NOT NULL DEFAULT 0, UserName text NOT NULL DEFAULT '', WantBuyNumber text NOT NULL DEFAULT '',
+  OrderStatus integer NOT NULL DEFAULT 0, UpdateDate timestamp NOT NULL DEFAULT now(), AddressID integer NOT NULL DEFAULT 0);
+CREATE FUNCTION nsf_WantBuy_AddWantBuy("WantBuyID" integer, "ProductName" text, "URL" text, "Feature" text, "Comment" text, "Type" integer,
+  "UserName" text, "WantBuyNumber" text, "OrderStatus" integer, "AddressID" integer) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_WantBuy VALUES ("WantBuyID", "ProductName", coalesce("URL", ''), coalesce("Feature", ''), coalesce("Comment", ''), "Type", "UserName",
+    "WantBuyNumber", "OrderStatus", now(), "AddressID") $$;
+CREATE FUNCTION nsf_WantBuy_UpdateWantBuy("WantBuyID" integer, "ProductName" text, "URL" text, "Feature" text, "Comment" text, "Type" integer,
+  "AddressID" integer) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_WantBuy SET ProductName = "ProductName", URL = coalesce("URL", ''), Feature = coalesce("Feature", ''), Comment = coalesce("Comment", ''),
+    Type = "Type", AddressID = "AddressID", UpdateDate = now() WHERE WantBuyID = "WantBuyID" $$;
+CREATE FUNCTION nsf_WantBuy_UpdateOrderStatus("WantBuyID" double precision, "OrderStatus" double precision) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_WantBuy SET OrderStatus = "OrderStatus"::integer, UpdateDate = now() WHERE WantBuyID = "WantBuyID"::integer $$;
+CREATE FUNCTION nsf_WantBuy_DeleteWantBuy("wantBuyID" integer) RETURNS void LANGUAGE sql AS $$ DELETE FROM nsf_WantBuy WHERE WantBuyID = "wantBuyID" $$;
+CREATE FUNCTION nsf_WantBuy_GetWantBuy("wantBuyID" integer) RETURNS SETOF nsf_WantBuy LANGUAGE sql AS $$
+  SELECT * FROM nsf_WantBuy WHERE WantBuyID = "wantBuyID" $$;
+CREATE FUNCTION nsf_WantBuy_GetWantBuyList("pagesize" integer DEFAULT 0, "pageindex" integer DEFAULT 1, "OrderType" boolean DEFAULT true,
+  "SqlWhere" text DEFAULT '', "IsCount" boolean DEFAULT false) RETURNS SETOF nsf_WantBuy LANGUAGE plpgsql AS $$
+DECLARE cond text := coalesce(nullif(trim("SqlWhere"), ''), 'true');
+BEGIN
+  IF "IsCount" THEN
+    RETURN QUERY EXECUTE 'SELECT * FROM jsonb_populate_record(NULL::nsf_WantBuy, jsonb_build_object(''wantbuyid'',
+      (SELECT count(*) FROM nsf_WantBuy WHERE ' || cond || ')))';
+  ELSE
+    RETURN QUERY EXECUTE 'SELECT * FROM nsf_WantBuy WHERE ' || cond || ' ORDER BY WantBuyID' || CASE WHEN "OrderType" THEN ' DESC' ELSE '' END
+      || ' LIMIT $1 OFFSET $2' USING $1, ($2 - 1) * $1;
+  END IF;
+END $$;
+
+-- Tracking of what visitors do (BehaviorID 2 is viewing a product). TrackerCookie is set by SynchTrackingCookie.
+CREATE TABLE nsf_Tracker (TrackingID integer PRIMARY KEY, UserName text NOT NULL DEFAULT '', AdID integer NOT NULL DEFAULT 0, PromoID integer NOT NULL DEFAULT 0,
+  ProductID text NOT NULL DEFAULT '', CategoryID integer NOT NULL DEFAULT 0, PageURL text NOT NULL DEFAULT '', BehaviorID integer NOT NULL DEFAULT 0,
+  SearchString text NOT NULL DEFAULT '', SessionID text NOT NULL DEFAULT '', CreatedOn timestamp NOT NULL DEFAULT clock_timestamp(),
+  TrackerCookie text NOT NULL DEFAULT '');
+CREATE FUNCTION nsf_Tracker_AddTracker("TrackingID" integer, "UserName" text, "AdID" integer, "PromoID" integer, "ProductID" text, "CategoryID" integer,
+  "PageURL" text, "BehaviorID" integer, "SearchString" text, "SessionID" text) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO nsf_Tracker (TrackingID, UserName, AdID, PromoID, ProductID, CategoryID, PageURL, BehaviorID, SearchString, SessionID)
+  VALUES ("TrackingID", coalesce("UserName", ''), "AdID", "PromoID", coalesce("ProductID", ''), "CategoryID", coalesce("PageURL", ''), "BehaviorID",
+    coalesce("SearchString", ''), coalesce("SessionID", '')) $$;
+CREATE FUNCTION NSF_Tracker_GetByBehaviorID("behaviorID" integer) RETURNS SETOF nsf_Tracker LANGUAGE sql AS $$
+  SELECT * FROM nsf_Tracker WHERE BehaviorID = "behaviorID" ORDER BY TrackingID $$;
+CREATE FUNCTION NSF_Tracker_GetByProductAndBehavior("behaviorID" integer, "sku" text) RETURNS SETOF nsf_Tracker LANGUAGE sql AS $$
+  SELECT * FROM nsf_Tracker WHERE BehaviorID = "behaviorID" AND ProductID = "sku" ORDER BY TrackingID $$;
+CREATE FUNCTION NSF_Tracker_SynchTrackingCookie("userName" text, "trackerCookie" text) RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Tracker SET TrackerCookie = "trackerCookie" WHERE UserName = "userName" AND TrackerCookie = '' $$;
+-- The products the user viewed, the latest first.
+CREATE FUNCTION NSF_Tracker_GetRecentlyViewedProducts("username" text) RETURNS TABLE(ProductID text, ProductName text, ViewedOn timestamp)
+  LANGUAGE sql AS $$
+  SELECT t.ProductID, coalesce(max(p.ProductName), ''), max(t.CreatedOn) FROM nsf_Tracker t
+  LEFT JOIN nsf_Product p ON p.ProductID::text = t.ProductID WHERE t.UserName = $1 AND t.BehaviorID = 2 AND t.ProductID <> ''
+  GROUP BY t.ProductID ORDER BY max(t.CreatedOn) DESC, max(t.TrackingID) DESC $$;
