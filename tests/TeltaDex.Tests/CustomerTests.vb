@@ -87,6 +87,8 @@ Public Class CustomerTests
     Private Shared Function TrackVisit(ByVal page As Page) As Object
         TrackerController.Add(BehaviorType.ViewProduct, page.Request("product"))
         TrackerController.Add(BehaviorType.Search, 7, "", "lamp")
+        TrackerController.Add(BehaviorType.ViewCategory, 8)
+        TrackerController.Add(BehaviorType.ViewCategory)
         Return page.Session.SessionID
     End Function
 
@@ -107,6 +109,13 @@ Public Class CustomerTests
             End While
             Assert.True(found)
         End Using
+        Dim categories As New List(Of Integer)
+        Using reader As IDataReader = TrackerController.GetByBehaviorID(BehaviorType.ViewCategory)
+            While reader.Read()
+                If reader("SessionID") = sessionID Then categories.Add(reader("CategoryID"))
+            End While
+        End Using
+        Assert.Equal({8, 0}, categories)
     End Sub
 
     <Fact>

@@ -145,8 +145,11 @@ Public Class ProductTests
         Dim attributes As New ProductAttributeCollection()
         attributes.Add(New ProductAttributeInfo With {.Name = "Size", .SelectionList = "S,M,L", .ItemOrder = 2})
         attributes.Insert(0, New ProductAttributeInfo With {.Name = "Colour", .SelectionList = "Red", .ItemOrder = 3})
-        attributes.Add(New ProductAttributeInfo With {.Name = "Gone", .ItemOrder = 1})
-        attributes.RemoveAt(2)
+        Dim gone As New ProductAttributeInfo With {.Name = "Gone", .ItemOrder = 1}
+        attributes.Add(gone)
+        attributes.Add(New ProductAttributeInfo With {.Name = "Gone too", .ItemOrder = 0})
+        attributes.RemoveAt(3)
+        attributes.Remove(gone)
         attributes.Sort()
         Assert.Equal("<b>Size</b>: S,M,L<br><b>Colour</b>: Red<br>", attributes.ToString())
         Dim readBack = CType(Utility.XmlToObject(GetType(ProductAttributeCollection), attributes.ToXML()), ProductAttributeCollection)
