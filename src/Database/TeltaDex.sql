@@ -10,6 +10,22 @@ CREATE FUNCTION nsf_Globals_GetKeys("KeyName" text) RETURNS integer LANGUAGE sql
   INSERT INTO nsf_Keys AS k (KeyName, KeyValue) VALUES ("KeyName", 1)
   ON CONFLICT (KeyName) DO UPDATE SET KeyValue = k.KeyValue + 1 RETURNING k.KeyValue $$;
 
+-- The rows of rowType's table that match cond (SQL text, as the callers pass it), sorted by sortBy
+-- and then keyName, one page of them (a pageSize of NULL gives all). With isCount, one row whose
+-- keyName column holds the number of matching rows.
+CREATE FUNCTION nsf_f_GetPage(rowType anyelement, cond text, sortBy text, isDesc boolean, pageSize integer, pageIndex integer,
+  isCount boolean, keyName text) RETURNS SETOF anyelement LANGUAGE plpgsql AS $$
+DECLARE source text := pg_typeof(rowType)::text || ' WHERE ' || coalesce(nullif(trim(cond), ''), 'true');
+BEGIN
+  IF isCount THEN
+    RETURN QUERY EXECUTE 'SELECT * FROM jsonb_populate_record($1, jsonb_build_object($2, (SELECT count(*) FROM ' || source || ')))'
+      USING rowType, lower(keyName);
+  ELSE
+    RETURN QUERY EXECUTE 'SELECT * FROM ' || source || ' ORDER BY ' || sortBy || CASE WHEN isDesc THEN ' DESC' ELSE '' END || ', ' || keyName
+      || ' LIMIT $1 OFFSET $2' USING pageSize, (pageIndex - 1) * pageSize;
+  END IF;
+END $$;
+
 -- Brand
 CREATE TABLE nsf_Brand (BrandID integer PRIMARY KEY, Brand text NOT NULL DEFAULT '', Manufacturer text NOT NULL DEFAULT '',
   Description text NOT NULL DEFAULT '', ItemOrder integer NOT NULL DEFAULT 0, LogoPath text NOT NULL DEFAULT '',
@@ -93,15 +109,11 @@ CREATE FUNCTION nsf_Feature_UpdateFeatureGroup("FeatureGroupID" integer, "Featur
 CREATE TABLE nsf_FeatureItem (FeatureID integer PRIMARY KEY, FeatureGroupID integer NOT NULL DEFAULT 0, FeatureName text NOT NULL DEFAULT '',
   DataType integer NOT NULL DEFAULT 0, Description text NOT NULL DEFAULT '', SelectType integer NOT NULL DEFAULT 0, IsSearch boolean NOT NULL DEFAULT false,
   IsValid boolean NOT NULL DEFAULT true, ItemOrder integer NOT NULL DEFAULT 0);
-CREATE FUNCTION nsf_Feature_GetFeatureItemList("FeatureGroupID" integer, "IsCount" boolean) RETURNS SETOF nsf_FeatureItem LANGUAGE plpgsql AS $$
-BEGIN
-  IF "IsCount" THEN
-    RETURN QUERY SELECT * FROM jsonb_populate_record(NULL::nsf_FeatureItem, jsonb_build_object('featureid',
-      (SELECT count(*) FROM nsf_FeatureItem WHERE FeatureGroupID = "FeatureGroupID")));
-  ELSE
-    RETURN QUERY SELECT * FROM nsf_FeatureItem WHERE FeatureGroupID = "FeatureGroupID" ORDER BY ItemOrder, FeatureID;
-  END IF;
-END $$;
+CREATE FUNCTION nsf_Feature_GetFeatureItemList("FeatureGroupID" integer, "IsCount" boolean) RETURNS SETOF nsf_FeatureItem LANGUAGE sql AS $$
+  SELECT * FROM nsf_FeatureItem WHERE NOT "IsCount" AND FeatureGroupID = "FeatureGroupID"
+  UNION ALL SELECT * FROM jsonb_populate_record(NULL::nsf_FeatureItem, jsonb_build_object('featureid',
+    (SELECT count(*) FROM nsf_FeatureItem WHERE FeatureGroupID = "FeatureGroupID"))) WHERE "IsCount"
+  ORDER BY ItemOrder, FeatureID $$;
 CREATE FUNCTION nsf_Feature_GetFeatureItem("FeatureID" integer) RETURNS SETOF nsf_FeatureItem LANGUAGE sql AS $$
   SELECT * FROM nsf_FeatureItem WHERE FeatureID = "FeatureID" $$;
 CREATE FUNCTION nsf_Feature_AddFeatureItem("FeatureID" integer, "FeatureGroupID" integer, "FeatureName" text, "DataType" integer, "Description" text,
@@ -230,17 +242,8 @@ CREATE FUNCTION nsf_Product_GetProduct("ProductID" integer) RETURNS SETOF nsf_Pr
   SELECT * FROM nsf_ProductList WHERE ProductID = "ProductID" $$;
 -- A page of products: strWhere is SQL text, fldName the sort column, OrderType true for descending. IsReCount gives the count.
 CREATE FUNCTION nsf_Product_GetProductList("fldName" text, "OrderType" boolean, "IsReCount" boolean DEFAULT false, "PageSize" integer DEFAULT 0,
-  "PageIndex" integer DEFAULT 1, "strWhere" text DEFAULT '') RETURNS SETOF nsf_ProductList LANGUAGE plpgsql AS $$
-DECLARE cond text := coalesce(nullif(trim("strWhere"), ''), 'true');
-BEGIN
-  IF "IsReCount" THEN
-    RETURN QUERY EXECUTE 'SELECT * FROM jsonb_populate_record(NULL::nsf_ProductList, jsonb_build_object(''productid'',
-      (SELECT count(*) FROM nsf_ProductList WHERE ' || cond || ')))';
-  ELSE
-    RETURN QUERY EXECUTE 'SELECT * FROM nsf_ProductList WHERE ' || cond || ' ORDER BY ' || "fldName" || CASE WHEN "OrderType" THEN ' DESC' ELSE '' END
-      || ', ProductID LIMIT $1 OFFSET $2' USING "PageSize", ("PageIndex" - 1) * "PageSize";
-  END IF;
-END $$;
+  "PageIndex" integer DEFAULT 1, "strWhere" text DEFAULT '') RETURNS SETOF nsf_ProductList LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetPage(NULL::nsf_ProductList, "strWhere", "fldName", "OrderType", "PageSize", "PageIndex", "IsReCount", 'ProductID') $$;
 CREATE FUNCTION nsf_Product_GetProductIDByCategoryID("CategoryID" integer) RETURNS TABLE(ProductID integer) LANGUAGE sql AS $$
   SELECT ProductID FROM nsf_f_GetProductIDByCategoryID("CategoryID") ORDER BY ProductID $$;
 CREATE FUNCTION nsf_Product_GetCategoryID("ProductID" integer) RETURNS integer LANGUAGE sql AS $$
@@ -359,17 +362,8 @@ CREATE FUNCTION nsf_Order_AddOrder("OrderID" integer, "OrderNumber" text, "UserN
 CREATE FUNCTION nsf_Order_GetOrder("orderID" text) RETURNS SETOF nsf_Order LANGUAGE sql AS $$
   SELECT * FROM nsf_Order WHERE OrderID = "orderID"::integer $$;
 CREATE FUNCTION nsf_Order_GetOrderListByPage("pagesize" integer DEFAULT 0, "pageindex" integer DEFAULT 1, "OrderType" boolean DEFAULT true,
-  "SqlWhere" text DEFAULT '', "IsCount" boolean DEFAULT false) RETURNS SETOF nsf_Order LANGUAGE plpgsql AS $$
-DECLARE cond text := coalesce(nullif(trim("SqlWhere"), ''), 'true');
-BEGIN
-  IF "IsCount" THEN
-    RETURN QUERY EXECUTE 'SELECT * FROM jsonb_populate_record(NULL::nsf_Order, jsonb_build_object(''orderid'',
-      (SELECT count(*) FROM nsf_Order WHERE ' || cond || ')))';
-  ELSE
-    RETURN QUERY EXECUTE 'SELECT * FROM nsf_Order WHERE ' || cond || ' ORDER BY OrderID' || CASE WHEN "OrderType" THEN ' DESC' ELSE '' END
-      || ' LIMIT $1 OFFSET $2' USING $1, ($2 - 1) * $1;
-  END IF;
-END $$;
+  "SqlWhere" text DEFAULT '', "IsCount" boolean DEFAULT false) RETURNS SETOF nsf_Order LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetPage(NULL::nsf_Order, "SqlWhere", 'OrderID', "OrderType", "pagesize", "pageindex", "IsCount", 'OrderID') $$;
 CREATE FUNCTION nsf_Order_DeleteOrder("OrderID" integer) RETURNS void LANGUAGE sql AS $$
   DELETE FROM nsf_OrderDetail WHERE OrderID = "OrderID";
   DELETE FROM nsf_OrderNote WHERE OrderID = "OrderID";
@@ -391,20 +385,15 @@ CREATE TABLE nsf_OrderNote (NoteID integer PRIMARY KEY, OrderID integer NOT NULL
 CREATE FUNCTION nsf_Order_AddOrderNote("NoteID" integer, "OrderID" integer, "Note" text, "OrderStatus" integer, "Date" date, "Action" integer)
   RETURNS void LANGUAGE sql AS $$
   INSERT INTO nsf_OrderNote VALUES ("NoteID", "OrderID", coalesce("Note", ''), "OrderStatus", "Date", "Action") $$;
-CREATE FUNCTION nsf_Order_GetOrderNoteList("WhereCondition" text, "OrderByExpression" text) RETURNS SETOF nsf_OrderNote LANGUAGE plpgsql AS $$
-BEGIN
-  RETURN QUERY EXECUTE 'SELECT * FROM nsf_OrderNote WHERE ' || coalesce(nullif(trim("WhereCondition"), ''), 'true')
-    || ' ORDER BY ' || coalesce(nullif(trim("OrderByExpression"), ''), 'NoteID') || ', NoteID';
-END $$;
+CREATE FUNCTION nsf_Order_GetOrderNoteList("WhereCondition" text, "OrderByExpression" text) RETURNS SETOF nsf_OrderNote LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetPage(NULL::nsf_OrderNote, "WhereCondition", "OrderByExpression", false, NULL, 1, false, 'NoteID') $$;
 
 -- Payment methods. IsValid is an integer, as PaymentController's own SQL writes it.
 CREATE TABLE nsf_PaymentMethod (PaymentMethodID integer PRIMARY KEY, PaymentGateway integer NOT NULL DEFAULT 0, PaymentMethodName text NOT NULL DEFAULT '',
   MerchantID text NOT NULL DEFAULT '', MerchantKey text NOT NULL DEFAULT '', Currency text NOT NULL DEFAULT '', Button integer NOT NULL DEFAULT 0,
   IsValid integer NOT NULL DEFAULT 1, ItemOrder integer NOT NULL DEFAULT 0, Description text NOT NULL DEFAULT '', Expressions text NOT NULL DEFAULT '');
-CREATE FUNCTION nsf_Payment_GetPaymentMethodList("strWhere" text DEFAULT '') RETURNS SETOF nsf_PaymentMethod LANGUAGE plpgsql AS $$
-BEGIN
-  RETURN QUERY EXECUTE 'SELECT * FROM nsf_PaymentMethod WHERE ' || coalesce(nullif(trim("strWhere"), ''), 'true') || ' ORDER BY ItemOrder, PaymentMethodID';
-END $$;
+CREATE FUNCTION nsf_Payment_GetPaymentMethodList("strWhere" text DEFAULT '') RETURNS SETOF nsf_PaymentMethod LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetPage(NULL::nsf_PaymentMethod, "strWhere", 'ItemOrder', false, NULL, 1, false, 'PaymentMethodID') $$;
 CREATE FUNCTION nsf_Payment_GetPaymentMethod("PaymentMethodID" integer DEFAULT NULL, "PaymentGateway" integer DEFAULT NULL)
   RETURNS SETOF nsf_PaymentMethod LANGUAGE sql AS $$
   SELECT * FROM nsf_PaymentMethod WHERE PaymentMethodID = "PaymentMethodID" OR PaymentGateway = "PaymentGateway" ORDER BY IsValid DESC, PaymentMethodID $$;
@@ -521,11 +510,8 @@ CREATE FUNCTION nsf_SpecialOffer_AddSpecialOffer("OfferID" integer, "Title" text
 CREATE FUNCTION nsf_SpecialOffer_GetSpecialOffer("OfferID" integer) RETURNS SETOF nsf_SpecialOffer LANGUAGE sql AS $$
   SELECT * FROM nsf_SpecialOffer WHERE OfferID = "OfferID" $$;
 CREATE FUNCTION nsf_SpecialOffer_GetSpecialOfferList("WhereString" text DEFAULT '', "Top" integer DEFAULT 0) RETURNS SETOF nsf_SpecialOffer
-  LANGUAGE plpgsql AS $$
-BEGIN
-  RETURN QUERY EXECUTE 'SELECT * FROM nsf_SpecialOffer WHERE ' || coalesce(nullif(trim("WhereString"), ''), 'true') || ' ORDER BY OfferID'
-    || CASE WHEN "Top" > 0 THEN ' LIMIT ' || "Top" ELSE '' END;
-END $$;
+  LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetPage(NULL::nsf_SpecialOffer, "WhereString", 'OfferID', false, nullif("Top", 0), 1, false, 'OfferID') $$;
 CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialType("OfferID" integer, "ConditionType" integer DEFAULT NULL, "BonusType" integer DEFAULT NULL)
   RETURNS void LANGUAGE sql AS $$
   UPDATE nsf_SpecialOffer SET ConditionType = coalesce("ConditionType", ConditionType), BonusType = coalesce("BonusType", BonusType)
@@ -669,11 +655,8 @@ CREATE FUNCTION nsf_User_GetUserByUserName("Username" text) RETURNS SETOF nsf_Us
   SELECT * FROM nsf_User WHERE UserName = "Username" $$;
 CREATE FUNCTION nsf_User_GetAdmin() RETURNS SETOF nsf_User LANGUAGE sql AS $$ SELECT * FROM nsf_User WHERE UserType = 1 ORDER BY UserID $$;
 CREATE FUNCTION nsf_User_GetUserListByPage("pagesize" integer, "pageindex" integer, "OrderType" boolean, "SqlWhere" text DEFAULT '')
-  RETURNS SETOF nsf_User LANGUAGE plpgsql AS $$
-BEGIN
-  RETURN QUERY EXECUTE 'SELECT * FROM nsf_User WHERE ' || coalesce(nullif(trim("SqlWhere"), ''), 'true') || ' ORDER BY UserID'
-    || CASE WHEN "OrderType" THEN ' DESC' ELSE '' END || ' LIMIT $1 OFFSET $2' USING $1, ($2 - 1) * $1;
-END $$;
+  RETURNS SETOF nsf_User LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetPage(NULL::nsf_User, "SqlWhere", 'UserID', "OrderType", "pagesize", "pageindex", false, 'UserID') $$;
 
 -- Want-buy requests (拍购, 代购) with their own order status.
 CREATE TABLE nsf_WantBuy (WantBuyID integer PRIMARY KEY, ProductName text NOT NULL DEFAULT '', URL text NOT NULL DEFAULT '', Feature text NOT NULL DEFAULT '',
@@ -693,17 +676,8 @@ CREATE FUNCTION nsf_WantBuy_DeleteWantBuy("wantBuyID" integer) RETURNS void LANG
 CREATE FUNCTION nsf_WantBuy_GetWantBuy("wantBuyID" integer) RETURNS SETOF nsf_WantBuy LANGUAGE sql AS $$
   SELECT * FROM nsf_WantBuy WHERE WantBuyID = "wantBuyID" $$;
 CREATE FUNCTION nsf_WantBuy_GetWantBuyList("pagesize" integer DEFAULT 0, "pageindex" integer DEFAULT 1, "OrderType" boolean DEFAULT true,
-  "SqlWhere" text DEFAULT '', "IsCount" boolean DEFAULT false) RETURNS SETOF nsf_WantBuy LANGUAGE plpgsql AS $$
-DECLARE cond text := coalesce(nullif(trim("SqlWhere"), ''), 'true');
-BEGIN
-  IF "IsCount" THEN
-    RETURN QUERY EXECUTE 'SELECT * FROM jsonb_populate_record(NULL::nsf_WantBuy, jsonb_build_object(''wantbuyid'',
-      (SELECT count(*) FROM nsf_WantBuy WHERE ' || cond || ')))';
-  ELSE
-    RETURN QUERY EXECUTE 'SELECT * FROM nsf_WantBuy WHERE ' || cond || ' ORDER BY WantBuyID' || CASE WHEN "OrderType" THEN ' DESC' ELSE '' END
-      || ' LIMIT $1 OFFSET $2' USING $1, ($2 - 1) * $1;
-  END IF;
-END $$;
+  "SqlWhere" text DEFAULT '', "IsCount" boolean DEFAULT false) RETURNS SETOF nsf_WantBuy LANGUAGE sql AS $$
+  SELECT * FROM nsf_f_GetPage(NULL::nsf_WantBuy, "SqlWhere", 'WantBuyID', "OrderType", "pagesize", "pageindex", "IsCount", 'WantBuyID') $$;
 
 -- Tracking of what visitors do (BehaviorID 2 is viewing a product). TrackerCookie is set by SynchTrackingCookie.
 CREATE TABLE nsf_Tracker (TrackingID integer PRIMARY KEY, UserName text NOT NULL DEFAULT '', AdID integer NOT NULL DEFAULT 0, PromoID integer NOT NULL DEFAULT 0,
