@@ -9,7 +9,7 @@ export MONO_IOMAP=all
 ./db.sh fresh
 
 dotnet build tests/TeltaDex.Tests/TeltaDex.Tests.vbproj -c Release -nologo -v q -clp:ErrorsOnly
-runner=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
+runner=$(dotnet nuget locals global-packages -l | awk '/^global-packages:/ {print $2}')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 status=0
 mono "$runner" tests/TeltaDex.Tests/bin/Release/net48/TeltaDex.Tests.dll -noshadow "$@" | tee /tmp/teltadex-tests.log || status=$?
 # The plain closing line: N passed, N failed.
