@@ -130,14 +130,11 @@ Namespace Global.Microsoft.Practices.EnterpriseLibrary.Data
             If value Is Nothing OrElse value Is DBNull.Value Then Return DBNull.Value
             Select Case dbType
                 Case DbType.Int32 : Return Convert.ToInt32(value)
-                Case DbType.Int16 : Return Convert.ToInt16(value)
-                Case DbType.Int64 : Return Convert.ToInt64(value)
                 Case DbType.Boolean : Return Convert.ToBoolean(value)
                 Case DbType.Decimal, DbType.Currency : Return Convert.ToDecimal(value)
                 Case DbType.Double : Return Convert.ToDouble(value)
                 Case DbType.Date, DbType.DateTime : Return Convert.ToDateTime(value)
-                Case DbType.String, DbType.AnsiString, DbType.StringFixedLength, DbType.AnsiStringFixedLength
-                    Return Convert.ToString(value)
+                Case DbType.String : Return Convert.ToString(value)
             End Select
             Return value
         End Function

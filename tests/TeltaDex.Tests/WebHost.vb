@@ -40,11 +40,6 @@ Public Class WebHost
         Return Nothing
     End Function
 
-    ''' <summary>The folder the site runs from.</summary>
-    Public Function PhysicalPath() As String
-        Return HttpRuntime.AppDomainAppPath
-    End Function
-
     ''' <summary>
     ''' Runs action in a request for run.aspx?query, a form POST when form is given, as userName when
     ''' one is given, and returns what it returns. An exception it throws is thrown here.
