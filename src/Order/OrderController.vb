@@ -142,9 +142,9 @@ Public Class OrderController
                 s += String.Format(",{0}", CInt(ac).ToString())
             Next
             ' Drops the leading comma. This only works because Actions is non-empty here. For
-            ' example, two actions with values 3 and 5 give " AND OrderStatus IN (3,5)".
+            ' example, two actions with values 3 and 5 give " AND Action IN (3,5)".
             s = s.Substring(1)
-            wherecondition &= " AND OrderStatus IN (" & s & ")"
+            wherecondition &= " AND Action IN (" & s & ")"
         End If
         Return GetOrderNoteList(wherecondition)
     End Function
@@ -365,6 +365,7 @@ Public Class OrderController
         o.ShippingMethodID = CInt(dr("ShippingMethodID"))
         o.ShipState = CStr(dr("ShipState"))
         o.ShipPhone = CStr(dr("ShipPhone"))
+        o.ShipPostalCode = CStr(dr("ShipPostalCode"))
         ' The integer is cast to the enum without a range check, so an unknown value is kept as it
         ' is.
         o.OrderStatus = CType(CInt(dr("OrderStatus")), OrderStatus)

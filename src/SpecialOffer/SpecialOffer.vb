@@ -396,6 +396,7 @@ Namespace SpecialOffer
             Dim price As New SpecialOfferBonusPriceInfo
             price.OfferID = Utility.GetInt32(dr, "OfferID")
             price.ProductID = Utility.GetInt32(dr, "ProductID")
+            price.BounsType = CType(Utility.GetInt32(dr, "BounsType"), BonusType)
             price.ProductName = Utility.GetString(dr, "ProductName")
             price.Price = Utility.GetDecimal(dr, "Price")
             price.AdjustPrice = Utility.GetDecimal(dr, "AdjustPrice")

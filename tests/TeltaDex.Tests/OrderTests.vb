@@ -5,7 +5,7 @@ Public Class OrderTests
     Friend Shared Function NewOrder(ByVal paymentMethodID As Integer, ByVal total As Decimal, ParamArray lines As OrderDetailInfo()) As OrderInfo
         Dim order As New OrderInfo With {.UserName = "ann", .ProductSubtotalFee = total, .TotalFee = total, .ShippingFee = 5D,
             .PaymentMethodID = paymentMethodID.ToString(), .ShippingMethodID = 1, .OrderDate = New Date(2026, 3, 1, 10, 30, 0), .BillingName = "Ann",
-            .ShipName = "Ann", .ShipCity = "Paris"}
+            .ShipName = "Ann", .ShipCity = "Paris", .ShipPostalCode = "100010"}
         OrderController.CreateOrder(order, New List(Of OrderDetailInfo)(lines))
         Return order
     End Function
@@ -21,8 +21,8 @@ Public Class OrderTests
         Assert.NotNull(line.OrderDetailID)
 
         Dim read As OrderInfo = OrderController.GetOrder(order.OrderID)
-        Assert.Equal(New Object() {order.OrderNumber, "ann", 23D, "Paris", OrderStatus.Created, New Date(2026, 3, 1, 10, 30, 0)},
-                     New Object() {read.OrderNumber, read.UserName, read.TotalFee, read.ShipCity, read.OrderStatus, read.OrderDate})
+        Assert.Equal(New Object() {order.OrderNumber, "ann", 23D, "Paris", "100010", OrderStatus.Created, New Date(2026, 3, 1, 10, 30, 0)},
+                     New Object() {read.OrderNumber, read.UserName, read.TotalFee, read.ShipCity, read.ShipPostalCode, read.OrderStatus, read.OrderDate})
         Dim detail As OrderDetailInfo = OrderController.GetOrderDetailList(order.OrderID).Single()
         Assert.Equal(New Object() {line.OrderDetailID, productID, 2, "Teapot", "blue"},
                      New Object() {detail.OrderDetailID, detail.ProductID, detail.Quantity, detail.ProductName, detail.ProductOptions})
@@ -52,7 +52,7 @@ Public Class OrderTests
     End Sub
 
     <Fact>
-    Public Sub NotesAreListedAllOrByTheStatusesOfTheGivenActions()
+    Public Sub NotesAreListedAllOrByTheirActions()
         Dim order As OrderInfo = NewOrder(1, 1D)
         Dim first As New OrderNoteInfo With {.OrderID = order.OrderID, .Note = "placed", .OrderStatus = OrderStatus.Created, .NoteDate = New Date(2026, 1, 1), .Action = OrderAction.CustomerNote}
         OrderController.AddOrderNote(first)
@@ -61,9 +61,9 @@ Public Class OrderTests
         Dim all As List(Of OrderNoteInfo) = OrderController.GetOrderNoteList(order.OrderID, New OrderAction() {})
         Assert.Equal({"placed", "paid"}, all.Select(Function(n) n.Note))
         Assert.Equal(OrderAction.Pay, all(1).Action)
-        ' The action numbers are matched against the notes' OrderStatus column.
-        Assert.Equal({"paid"}, OrderController.GetOrderNoteList(order.OrderID, {CType(CInt(OrderStatus.PaymentReceived), OrderAction)}).Select(Function(n) n.Note))
-        Assert.Equal({"placed", "paid"}, OrderController.GetOrderNoteList(order.OrderID, {CType(0, OrderAction), CType(2, OrderAction)}).Select(Function(n) n.Note))
+        ' Notes are chosen by their Action column, not by the status they were written under.
+        Assert.Equal({"placed"}, OrderController.GetOrderNoteList(order.OrderID, {OrderAction.CustomerNote}).Select(Function(n) n.Note))
+        Assert.Empty(OrderController.GetOrderNoteList(order.OrderID, {OrderAction.View}))
     End Sub
 
     <Fact>
