@@ -88,6 +88,7 @@ CREATE FUNCTION nsf_Category_GetNProductbyCategory("CategoryID" integer) RETURNS
   SELECT count(*)::integer FROM nsf_f_GetProductIDByCategoryID("CategoryID") $$;
 
 -- Feature groups, items and their selectable values.
+-- Where the caller doubles each apostrophe (all but AddFeatureItem), the text is stored as typed: '' turns back into '.
 CREATE TABLE nsf_FeatureGroup (FeatureGroupID integer PRIMARY KEY, FeatureGroupName text NOT NULL DEFAULT '', Description text NOT NULL DEFAULT '',
   ItemOrder integer NOT NULL DEFAULT 0, IsValid boolean NOT NULL DEFAULT true);
 CREATE FUNCTION nsf_Feature_GetFeatureGroupList() RETURNS SETOF nsf_FeatureGroup LANGUAGE sql AS $$
@@ -98,13 +99,13 @@ CREATE FUNCTION nsf_GetProductFeatureGroup("FeatureGroupID" integer) RETURNS SET
   SELECT * FROM nsf_FeatureGroup WHERE FeatureGroupID = "FeatureGroupID" $$;
 CREATE FUNCTION nsf_Feature_AddFeatureGroup("FeatureGroupID" integer, "FeatureGroupName" text, "Description" text, "ItemOrder" integer, "IsValid" boolean)
   RETURNS void LANGUAGE sql AS $$
-  INSERT INTO nsf_FeatureGroup VALUES ("FeatureGroupID", "FeatureGroupName", "Description", "ItemOrder", "IsValid") $$;
+  INSERT INTO nsf_FeatureGroup VALUES ("FeatureGroupID", replace("FeatureGroupName", '''''', ''''), replace("Description", '''''', ''''), "ItemOrder", "IsValid") $$;
 -- IsQuick changes only the order and the valid flag.
 CREATE FUNCTION nsf_Feature_UpdateFeatureGroup("FeatureGroupID" integer, "FeatureGroupName" text, "Description" text, "ItemOrder" integer,
   "IsValid" boolean, "IsQuick" boolean) RETURNS void LANGUAGE sql AS $$
   UPDATE nsf_FeatureGroup SET ItemOrder = "ItemOrder", IsValid = "IsValid",
-    FeatureGroupName = CASE WHEN "IsQuick" THEN FeatureGroupName ELSE "FeatureGroupName" END,
-    Description = CASE WHEN "IsQuick" THEN Description ELSE "Description" END
+    FeatureGroupName = CASE WHEN "IsQuick" THEN FeatureGroupName ELSE replace("FeatureGroupName", '''''', '''') END,
+    Description = CASE WHEN "IsQuick" THEN Description ELSE replace("Description", '''''', '''') END
   WHERE FeatureGroupID = "FeatureGroupID" $$;
 CREATE TABLE nsf_FeatureItem (FeatureID integer PRIMARY KEY, FeatureGroupID integer NOT NULL DEFAULT 0, FeatureName text NOT NULL DEFAULT '',
   DataType integer NOT NULL DEFAULT 0, Description text NOT NULL DEFAULT '', SelectType integer NOT NULL DEFAULT 0, IsSearch boolean NOT NULL DEFAULT false,
@@ -123,9 +124,9 @@ CREATE FUNCTION nsf_Feature_AddFeatureItem("FeatureID" integer, "FeatureGroupID"
 CREATE FUNCTION nsf_Feature_UpdateFeatureItem("FeatureID" integer, "FeatureName" text, "DataType" integer, "Description" text, "SelectType" integer,
   "IsSearch" boolean, "IsValid" boolean, "ItemOrder" integer, "IsQuick" boolean) RETURNS void LANGUAGE sql AS $$
   UPDATE nsf_FeatureItem SET ItemOrder = "ItemOrder", IsValid = "IsValid",
-    FeatureName = CASE WHEN "IsQuick" THEN FeatureName ELSE "FeatureName" END,
+    FeatureName = CASE WHEN "IsQuick" THEN FeatureName ELSE replace("FeatureName", '''''', '''') END,
     DataType = CASE WHEN "IsQuick" THEN DataType ELSE "DataType" END,
-    Description = CASE WHEN "IsQuick" THEN Description ELSE "Description" END,
+    Description = CASE WHEN "IsQuick" THEN Description ELSE replace("Description", '''''', '''') END,
     SelectType = CASE WHEN "IsQuick" THEN SelectType ELSE "SelectType" END,
     IsSearch = CASE WHEN "IsQuick" THEN IsSearch ELSE "IsSearch" END
   WHERE FeatureID = "FeatureID" $$;
@@ -135,9 +136,9 @@ CREATE FUNCTION nsf_Feature_GetFeatureSelectList("FeatureID" integer) RETURNS SE
   SELECT * FROM nsf_FeatureSelect WHERE FeatureID = "FeatureID" ORDER BY FeatureSelectID $$;
 CREATE FUNCTION nsf_Feature_AddFeatureSelect("FeatureSelectID" integer, "FeatureID" integer, "FeatureValue" text, "IsValid" boolean)
   RETURNS void LANGUAGE sql AS $$
-  INSERT INTO nsf_FeatureSelect VALUES ("FeatureSelectID", "FeatureID", "FeatureValue", "IsValid") $$;
+  INSERT INTO nsf_FeatureSelect VALUES ("FeatureSelectID", "FeatureID", replace("FeatureValue", '''''', ''''), "IsValid") $$;
 CREATE FUNCTION nsf_Feature_UpdateFeatureSelect("FeatureSelectID" integer, "FeatureValue" text, "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
-  UPDATE nsf_FeatureSelect SET FeatureValue = "FeatureValue", IsValid = "IsValid" WHERE FeatureSelectID = "FeatureSelectID" $$;
+  UPDATE nsf_FeatureSelect SET FeatureValue = replace("FeatureValue", '''''', ''''), IsValid = "IsValid" WHERE FeatureSelectID = "FeatureSelectID" $$;
 
 -- Currency
 CREATE TABLE nsf_Currency (CurrencyID integer PRIMARY KEY, Code text NOT NULL DEFAULT '', Description text NOT NULL DEFAULT '');
@@ -246,7 +247,7 @@ CREATE FUNCTION nsf_Product_GetProductList("fldName" text, "OrderType" boolean, 
   SELECT * FROM nsf_f_GetPage(NULL::nsf_ProductList, "strWhere", "fldName", "OrderType", "PageSize", "PageIndex", "IsReCount", 'ProductID') $$;
 CREATE FUNCTION nsf_Product_GetProductIDByCategoryID("CategoryID" integer) RETURNS TABLE(ProductID integer) LANGUAGE sql AS $$
   SELECT ProductID FROM nsf_f_GetProductIDByCategoryID("CategoryID") ORDER BY ProductID $$;
-CREATE FUNCTION nsf_Product_GetCategoryID("ProductID" integer) RETURNS integer LANGUAGE sql AS $$
+CREATE FUNCTION nsf_Product_GetCategoryID("ProductID" integer) RETURNS SETOF integer LANGUAGE sql AS $$
   SELECT CategoryID FROM nsf_Product WHERE ProductID = "ProductID" $$;
 CREATE FUNCTION nsf_Product_GetAttributeXML("ProductID" integer) RETURNS text LANGUAGE sql AS $$
   SELECT AttributeXML FROM nsf_Product WHERE ProductID = "ProductID" $$;
@@ -446,9 +447,9 @@ CREATE TABLE nsf_ShippingMethod (ShippingMethodID integer PRIMARY KEY, ShippingM
   ShippingMethodFeeType integer NOT NULL DEFAULT 0, IsInsurance boolean NOT NULL DEFAULT false, IsValid boolean NOT NULL DEFAULT true,
   ItemOrder integer NOT NULL DEFAULT 0, InsuranceFeeRate numeric NOT NULL DEFAULT 0, MiniInsuranceFee numeric NOT NULL DEFAULT 0,
   ShippingType integer NOT NULL DEFAULT 0);
--- ShippingRegionID, when given, is a LIKE pattern on the region ids ("%12%").
+-- ShippingRegionID, when given, is a region id in percent signs ("%12%"); it must stand whole between the commas of ",3,12,".
 CREATE FUNCTION nsf_Shipping_GetShippingMethodList("ShippingRegionID" text DEFAULT NULL) RETURNS SETOF nsf_ShippingMethod LANGUAGE sql AS $$
-  SELECT * FROM nsf_ShippingMethod WHERE "ShippingRegionID" IS NULL OR ShippingRegionIDs LIKE "ShippingRegionID" ORDER BY ItemOrder, ShippingMethodID $$;
+  SELECT * FROM nsf_ShippingMethod WHERE "ShippingRegionID" IS NULL OR ShippingRegionIDs LIKE '%,' || btrim("ShippingRegionID", '%') || ',%' ORDER BY ItemOrder, ShippingMethodID $$;
 CREATE FUNCTION nsf_Shipping_GetShippingMethod("ShippingMethodID" integer) RETURNS SETOF nsf_ShippingMethod LANGUAGE sql AS $$
   SELECT * FROM nsf_ShippingMethod WHERE ShippingMethodID = "ShippingMethodID" $$;
 CREATE FUNCTION nsf_Shipping_AddShippingMethod("ShippingMethodID" integer, "ShippingMethodName" text, "ShippingRegionIDs" text, "PaymentMethodIDs" text,
@@ -519,14 +520,16 @@ CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialType("OfferID" integer, "Condition
 -- Switches the offer between available (0) and unavailable (1).
 CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialStatus("OfferID" integer) RETURNS void LANGUAGE sql AS $$
   UPDATE nsf_SpecialOffer SET Status = CASE WHEN Status = 0 THEN 1 ELSE 0 END WHERE OfferID = "OfferID" $$;
+-- The promo texts and the updated title come with each apostrophe doubled; they are stored as typed.
 CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialOfferPromo("OfferID" integer, "ShortPromoImage" text, "ShortPromoText" text, "DetailedPromo" text)
   RETURNS void LANGUAGE sql AS $$
-  UPDATE nsf_SpecialOffer SET ShortPromoImage = "ShortPromoImage", ShortPromoText = "ShortPromoText", Detailedpromo = "DetailedPromo"
+  UPDATE nsf_SpecialOffer SET ShortPromoImage = replace("ShortPromoImage", '''''', ''''), ShortPromoText = replace("ShortPromoText", '''''', ''''),
+    Detailedpromo = replace("DetailedPromo", '''''', '''')
   WHERE OfferID = "OfferID" $$;
 -- A date left out keeps its value.
 CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialOffer("OfferID" integer, "IsValid" boolean, "Title" text, "IsDisplayShortPromo" boolean,
   "StartDate" date DEFAULT NULL, "EndDate" date DEFAULT NULL) RETURNS void LANGUAGE sql AS $$
-  UPDATE nsf_SpecialOffer SET IsValid = "IsValid", Title = "Title", IsDisplayShortPromo = "IsDisplayShortPromo",
+  UPDATE nsf_SpecialOffer SET IsValid = "IsValid", Title = replace("Title", '''''', ''''), IsDisplayShortPromo = "IsDisplayShortPromo",
     StartDate = coalesce("StartDate", StartDate), EndDate = coalesce("EndDate", EndDate) WHERE OfferID = "OfferID" $$;
 CREATE FUNCTION nsf_SpecialOffer_DeleteSpecialOffer("OfferID" integer) RETURNS void LANGUAGE sql AS $$
   DELETE FROM nsf_SpecialOfferProducts WHERE OfferID = "OfferID";
@@ -650,7 +653,7 @@ CREATE FUNCTION nsf_User_UpdateUser("UserName" text, "UserType" text, "Title" te
     MobilePhone = coalesce("MobilePhone", '') WHERE UserName = "UserName" $$;
 CREATE FUNCTION nsf_User_DeleteUser("UserId" integer) RETURNS void LANGUAGE sql AS $$ DELETE FROM nsf_User WHERE UserID = "UserId" $$;
 CREATE FUNCTION nsf_User_GetUser("UserID" integer) RETURNS SETOF nsf_User LANGUAGE sql AS $$ SELECT * FROM nsf_User WHERE UserID = "UserID" $$;
-CREATE FUNCTION nsf_User_GetUserName("UserID" integer) RETURNS text LANGUAGE sql AS $$ SELECT UserName FROM nsf_User WHERE UserID = "UserID" $$;
+CREATE FUNCTION nsf_User_GetUserName("UserID" integer) RETURNS SETOF text LANGUAGE sql AS $$ SELECT UserName FROM nsf_User WHERE UserID = "UserID" $$;
 CREATE FUNCTION nsf_User_GetUserByUserName("Username" text) RETURNS SETOF nsf_User LANGUAGE sql AS $$
   SELECT * FROM nsf_User WHERE UserName = "Username" $$;
 CREATE FUNCTION nsf_User_GetAdmin() RETURNS SETOF nsf_User LANGUAGE sql AS $$ SELECT * FROM nsf_User WHERE UserType = 1 ORDER BY UserID $$;

@@ -5,23 +5,24 @@ Public Class FeatureTests
     <Fact>
     Public Sub FeatureGroupsAreAddedReadAndUpdated()
         Dim controller As New FeatureController()
-        Dim groupID As Integer = controller.AddFeatureGroup(New FeatureGroupInfo With {.FeatureGroupName = "Size", .Description = "sizes", .ItemOrder = 3, .IsValid = True})
+        Dim groupID As Integer = controller.AddFeatureGroup(New FeatureGroupInfo With {.FeatureGroupName = "Men's sizes", .Description = "sizes", .ItemOrder = 3, .IsValid = True})
         Dim group As FeatureGroupInfo = controller.GetFeatureGroup(groupID)
-        Assert.Equal("Size", group.FeatureGroupName)
-        Assert.Equal("Size", controller.GetFeatureGroupName(groupID))
+        ' Text is read back as typed, though the controller doubles its apostrophes.
+        Assert.Equal("Men's sizes", group.FeatureGroupName)
+        Assert.Equal("Men's sizes", controller.GetFeatureGroupName(groupID))
         Assert.Equal("", controller.GetFeatureGroupName(-99))
         Assert.Contains(controller.GetFeatureGroupList(), Function(g) g.FeatureGroupID = groupID)
 
-        group.FeatureGroupName = "Measures"
+        group.FeatureGroupName = "Men's measures"
         controller.UpdataFeatureGroup(group)
-        Assert.Equal("Measures", controller.GetFeatureGroup(groupID).FeatureGroupName)
+        Assert.Equal("Men's measures", controller.GetFeatureGroup(groupID).FeatureGroupName)
         ' The quick update keeps the name and changes only order and validity.
         group.FeatureGroupName = "Ignored"
         group.ItemOrder = 8
         group.IsValid = False
         controller.UpdataFeatureGroup(group, True)
         group = controller.GetFeatureGroup(groupID)
-        Assert.Equal("Measures", group.FeatureGroupName)
+        Assert.Equal("Men's measures", group.FeatureGroupName)
         Assert.Equal(8, group.ItemOrder)
         Assert.False(group.IsValid)
     End Sub
@@ -40,16 +41,16 @@ Public Class FeatureTests
         Dim item As FeatureItemInfo = controller.GetProductFeatureItem(itemID)
         Assert.Equal("inches", item.Description)
         Assert.True(item.IsSearch)
-        item.FeatureName = "Size"
+        item.FeatureName = "Screen's size"
         controller.UpdataFeatureItem(item)
-        Assert.Equal("Size", controller.GetProductFeatureItem(itemID).FeatureName)
+        Assert.Equal("Screen's size", controller.GetProductFeatureItem(itemID).FeatureName)
 
-        controller.AddProductFeaturSelect(itemID, "15", True)
+        controller.AddProductFeaturSelect(itemID, "15'", True)
         controller.AddProductFeaturSelect(itemID, "17", False)
         Dim values As List(Of FeatureSelectInfo) = controller.GetProductSelectList(itemID)
-        Assert.Equal({"15", "17"}, values.Select(Function(v) v.FeatureValue))
-        controller.UpdataProductFeatureSelect(values(1).FeatureSelectID, "19", True)
-        Assert.Equal("19", controller.GetProductSelectList(itemID)(1).FeatureValue)
+        Assert.Equal({"15'", "17"}, values.Select(Function(v) v.FeatureValue))
+        controller.UpdataProductFeatureSelect(values(1).FeatureSelectID, "19'", True)
+        Assert.Equal("19'", controller.GetProductSelectList(itemID)(1).FeatureValue)
         Assert.True(controller.GetProductSelectList(itemID)(1).IsValid)
     End Sub
 

@@ -43,6 +43,7 @@ Public Class ProductTests
         ProductController.DeleteProduct(id)
         Assert.Null(ProductController.GetProduct(id))
         Assert.Equal("", ProductController.GetProductNormalImagePath(id))
+        Assert.Equal(0, ProductController.GetCategoryIDByProductID(id))
     End Sub
 
     <Fact>

@@ -34,16 +34,17 @@ Public Class ShippingTests
     Public Sub MethodsKeepTheirRegionsAndPaymentsAndAreListedByRegion()
         Dim controller As New ShippingController()
         Dim method As New ShippingMethodInfo With {.ShippingMethodName = "Courier", .ShippingPrice = 8D, .ShippingMethodDescription = "fast",
-            .IsValid = True, .ItemOrder = 1, .ShippingType = ShippingType.EMS, .ShippingRegionCollection = {"3", "5"}, .PaymentMethodCollection = {"7"}}
-        Assert.Equal(",3,5,", method.ShippingRegionIDs)
+            .IsValid = True, .ItemOrder = 1, .ShippingType = ShippingType.EMS, .ShippingRegionCollection = {"3", "15"}, .PaymentMethodCollection = {"7"}}
+        Assert.Equal(",3,15,", method.ShippingRegionIDs)
         Dim id As Integer = controller.AddShippingMethod(method)
 
         method = controller.GetShippingMethod(id)
-        Assert.Equal({"3", "5"}, method.ShippingRegionCollection)
+        Assert.Equal({"3", "15"}, method.ShippingRegionCollection)
         Assert.Equal({"7"}, method.PaymentMethodCollection)
         Assert.Equal(ShippingType.EMS, method.ShippingType)
-        Assert.Contains(controller.GetShippingMethodList(5), Function(m) m.ShippingMethodID = id)
-        Assert.DoesNotContain(controller.GetShippingMethodList(4), Function(m) m.ShippingMethodID = id)
+        Assert.Contains(controller.GetShippingMethodList(15), Function(m) m.ShippingMethodID = id)
+        ' A region matches only as a whole id: region 5 is not in ",3,15,".
+        Assert.DoesNotContain(controller.GetShippingMethodList(5), Function(m) m.ShippingMethodID = id)
         Assert.Contains(controller.GetShippingMethodList(), Function(m) m.ShippingMethodID = id)
 
         method.ShippingMethodName = "Express courier"

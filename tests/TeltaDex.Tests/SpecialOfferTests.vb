@@ -11,11 +11,11 @@ Public Class SpecialOfferTests
         Dim offer As SpecialOfferInfo = SpecialOfferController.GetSpecialOffer(id)
         Assert.Equal(New Object() {"Spring sale", SpecialOfferStatus.Available}, New Object() {offer.Title, offer.Status})
 
-        controller.UpdateSpecialOffer(id, True, "Spring", True, New Date(2026, 3, 1), New Date(2026, 4, 30))
-        controller.UpdateSpecialOfferPromo(id, "spring.png", "Save now", "All of March")
+        controller.UpdateSpecialOffer(id, True, "Mother's day", True, New Date(2026, 3, 1), New Date(2026, 4, 30))
+        controller.UpdateSpecialOfferPromo(id, "spring.png", "Don't wait", "All of March")
         controller.UpdateSpecailOfferType(id, CInt(ConditionType.Product), CInt(BonusType.Price))
         offer = SpecialOfferController.GetSpecialOffer(id)
-        Assert.Equal(New Object() {"Spring", True, New Date(2026, 3, 1), New Date(2026, 4, 30), "Save now", ConditionType.Product, BonusType.Price},
+        Assert.Equal(New Object() {"Mother's day", True, New Date(2026, 3, 1), New Date(2026, 4, 30), "Don't wait", ConditionType.Product, BonusType.Price},
                      New Object() {offer.Title, offer.IsDispalyShortPromo, offer.StartDate, offer.EndData, offer.ShortPromoText, offer.ConditionType, offer.BonusType})
 
         ' Dates given as Date.MinValue are left as they were; the typed form changes one type only.
@@ -59,9 +59,9 @@ Public Class SpecialOfferTests
         Assert.Empty(SpecialOfferController.GetSpecialOfferProductsList(id, "p", 0))
 
         controller.AddSpecailOffersBonusPrice(New SpecialOfferBonusPriceInfo With {.OfferID = id, .ProductID = productID, .AdjustPrice = 15D})
-        controller.UpdateSpecailOffersBonusPrice(New SpecialOfferBonusPriceInfo With {.OfferID = id, .ProductID = productID, .AdjustPrice = 12D})
+        controller.UpdateSpecailOffersBonusPrice(New SpecialOfferBonusPriceInfo With {.OfferID = id, .ProductID = productID, .BounsType = BonusType.Price, .AdjustPrice = 12D})
         Dim price As SpecialOfferBonusPriceInfo = controller.GetSpecialOfferBonusPriceList(id).Single()
-        Assert.Equal(New Object() {"Kettle", 20D, 12D}, New Object() {price.ProductName, price.Price, price.AdjustPrice})
+        Assert.Equal(New Object() {"Kettle", 20D, BonusType.Price, 12D}, New Object() {price.ProductName, price.Price, price.BounsType, price.AdjustPrice})
         controller.DeleteSpecailOffersBonusPrice(id, productID)
         Assert.Empty(controller.GetSpecialOfferBonusPriceList(id))
 

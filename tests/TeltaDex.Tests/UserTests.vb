@@ -28,13 +28,13 @@ Public Class UserTests
         controller.UpdateUser(user)
         Dim updated As String = String.Join("|", controller.GetUser(id.ToString()).Title, Membership.GetUser("bob").Email)
         Dim deleted As Boolean = controller.DeleteUser(id)
-        Return New Object() {id > 0, read, updated, deleted, controller.GetUser(id.ToString()) Is Nothing, Membership.GetUser("bob") Is Nothing,
+        Return New Object() {id > 0, read, updated, deleted, controller.GetUser(id.ToString()) Is Nothing, controller.GetUserName(id.ToString()) Is Nothing, Membership.GetUser("bob") Is Nothing,
                              CStr(ProfileBase.Create("bob", True)("Nickname"))}
     End Function
 
     <Fact>
     Public Sub UsersAreAddedReadUpdatedAndDeletedWithTheirMembership()
-        Assert.Equal(New Object() {True, "bob|Lyon|Customer|bob|True", "Mr|robert@shop.example", True, True, True, ""},
+        Assert.Equal(New Object() {True, "bob|Lyon|Customer|bob|True", "Mr|robert@shop.example", True, True, True, True, ""},
                      WebHost.Instance.Run(AddressOf UserLifecycle))
     End Sub
 
