@@ -1,7 +1,9 @@
 ' Stand-in for the ASP.NET Membership and Profile providers, whose defaults need SQL Server. A host
 ' configures these two in its config (system.web/membership and system.web/profile); they keep users
 ' and profile values in memory for the life of the application. Only what UserController and a
-' host's sign-up call is written; the other provider members throw NotSupportedException.
+' host's sign-up call is written. Callers get copies, so only UpdateUser changes a stored user. The
+' required settings properties return fixed values (no password retrieval or reset, no question and
+' answer, hashed passwords of at least one character); the other members throw NotSupportedException.
 Imports System.Configuration
 Imports System.Web.Profile
 Imports System.Web.Security
@@ -24,24 +26,31 @@ Public Class InMemoryMembershipProvider
                                            now, now, now, now, DateTime.MinValue)
             _users(username) = user
             status = MembershipCreateStatus.Success
-            Return user
+            Return Copy(user)
         End SyncLock
     End Function
 
     Public Overloads Overrides Function GetUser(ByVal username As String, ByVal userIsOnline As Boolean) As MembershipUser
         SyncLock _users
             Dim user As MembershipUser = Nothing
-            _users.TryGetValue(username, user)
-            Return user
+            If Not _users.TryGetValue(username, user) Then Return Nothing
+            Return Copy(user)
         End SyncLock
     End Function
 
     Public Overrides Sub UpdateUser(ByVal user As MembershipUser)
         SyncLock _users
             If Not _users.ContainsKey(user.UserName) Then Throw New Provider.ProviderException("No user " & user.UserName)
-            _users(user.UserName) = user
+            _users(user.UserName) = Copy(user)
         End SyncLock
     End Sub
+
+    ' A new MembershipUser with the given user's values.
+    Private Shared Function Copy(ByVal user As MembershipUser) As MembershipUser
+        Return New MembershipUser(user.ProviderName, user.UserName, user.ProviderUserKey, user.Email, user.PasswordQuestion, user.Comment,
+                                  user.IsApproved, user.IsLockedOut, user.CreationDate, user.LastLoginDate, user.LastActivityDate,
+                                  user.LastPasswordChangedDate, user.LastLockoutDate)
+    End Function
 
     Public Overrides Function DeleteUser(ByVal username As String, ByVal deleteAllRelatedData As Boolean) As Boolean
         SyncLock _users

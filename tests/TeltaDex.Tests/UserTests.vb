@@ -41,16 +41,17 @@ Public Class UserTests
     Private Shared Function Administrators(ByVal page As Page) As Object
         Dim controller As New UserController()
         Dim id As Integer = SignUp("root", UserType.Administrator)
-        Dim duplicate As Integer = controller.AddUser(New UserInfo With {.UserName = "root"})
+        SignUp("twin", UserType.Customer)
+        Dim duplicate As Integer = controller.AddUser(New UserInfo With {.UserName = "twin"})
         Return New Object() {controller.GetAdmins().Exists(Function(u) u.UserID = id), controller.DeleteUser(id),
                              controller.GetUser(id.ToString()) IsNot Nothing, Membership.GetUser("root") IsNot Nothing, duplicate,
-                             controller.GetCacheKey("root")}
+                             Membership.GetUser("twin") Is Nothing, controller.GetCacheKey("root")}
     End Function
 
     <Fact>
     Public Sub AdministratorsAreListedAndNeverDeleted()
         ' A failed add gives -1 and removes the membership user it was meant for.
-        Assert.Equal(New Object() {True, False, True, False, -1, "UserInfo|root"}, WebHost.Instance.Run(AddressOf Administrators))
+        Assert.Equal(New Object() {True, False, True, True, -1, True, "UserInfo|root"}, WebHost.Instance.Run(AddressOf Administrators))
     End Sub
 
     Private Shared Function Pages(ByVal page As Page) As Object
