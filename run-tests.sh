@@ -10,9 +10,4 @@ export MONO_IOMAP=all
 
 dotnet build tests/TeltaDex.Tests/TeltaDex.Tests.vbproj -c Release -nologo -v q -clp:ErrorsOnly
 runner=$(dotnet nuget locals global-packages -l | awk '/^global-packages:/ {print $2}')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
-status=0
-mono "$runner" tests/TeltaDex.Tests/bin/Release/net48/TeltaDex.Tests.dll -noshadow "$@" | tee /tmp/teltadex-tests.log || status=$?
-# The plain closing line: N passed, N failed.
-grep -o 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*' /tmp/teltadex-tests.log \
-    | awk -F'[:,] *' '{ print "tests: " $2 - $4 - $6 - $8 " passed, " $4 + $6 " failed, " $8 " skipped" }'
-exit $status
+mono "$runner" tests/TeltaDex.Tests/bin/Release/net48/TeltaDex.Tests.dll -noshadow "$@"
