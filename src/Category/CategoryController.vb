@@ -246,9 +246,9 @@ Namespace Category
 
         Public Shared Function GetCategoryName(ByVal categoryID As Integer) As String
             Using dataTB As DataTable = GetTreeTable()
-                ' The categoryID must exist in the cached table for rows(0) to be read.
+                ' An id that is not in the cached table gives "".
                 Dim rows() As DataRow = dataTB.Select(String.Format("[CategoryID]={0}", categoryID.ToString))
-                If Not IsNothing(rows) Then
+                If rows.Length > 0 Then
                     Return rows(0)("CategoryName")
                 End If
                 Return ""
@@ -262,10 +262,10 @@ Namespace Category
             Else
                 Using dataTB As DataTable = GetTreeTable()
                     Dim rows() As DataRow = dataTB.Select(String.Format("[CategoryID]={0}", categoryID.ToString))
-                    If Not IsNothing(rows) Then
+                    If rows.Length > 0 Then
                         Return rows(0)("CategoryFatherID")
                     End If
-                    Return ""
+                    Return 0
                 End Using
             End If
         End Function

@@ -88,7 +88,6 @@ CREATE FUNCTION nsf_Category_GetNProductbyCategory("CategoryID" integer) RETURNS
   SELECT count(*)::integer FROM nsf_f_GetProductIDByCategoryID("CategoryID") $$;
 
 -- Feature groups, items and their selectable values.
--- Where the caller doubles each apostrophe (all but AddFeatureItem), the text is stored as typed: '' turns back into '.
 CREATE TABLE nsf_FeatureGroup (FeatureGroupID integer PRIMARY KEY, FeatureGroupName text NOT NULL DEFAULT '', Description text NOT NULL DEFAULT '',
   ItemOrder integer NOT NULL DEFAULT 0, IsValid boolean NOT NULL DEFAULT true);
 CREATE FUNCTION nsf_Feature_GetFeatureGroupList() RETURNS SETOF nsf_FeatureGroup LANGUAGE sql AS $$
@@ -99,13 +98,13 @@ CREATE FUNCTION nsf_GetProductFeatureGroup("FeatureGroupID" integer) RETURNS SET
   SELECT * FROM nsf_FeatureGroup WHERE FeatureGroupID = "FeatureGroupID" $$;
 CREATE FUNCTION nsf_Feature_AddFeatureGroup("FeatureGroupID" integer, "FeatureGroupName" text, "Description" text, "ItemOrder" integer, "IsValid" boolean)
   RETURNS void LANGUAGE sql AS $$
-  INSERT INTO nsf_FeatureGroup VALUES ("FeatureGroupID", replace("FeatureGroupName", '''''', ''''), replace("Description", '''''', ''''), "ItemOrder", "IsValid") $$;
+  INSERT INTO nsf_FeatureGroup VALUES ("FeatureGroupID", "FeatureGroupName", "Description", "ItemOrder", "IsValid") $$;
 -- IsQuick changes only the order and the valid flag.
 CREATE FUNCTION nsf_Feature_UpdateFeatureGroup("FeatureGroupID" integer, "FeatureGroupName" text, "Description" text, "ItemOrder" integer,
   "IsValid" boolean, "IsQuick" boolean) RETURNS void LANGUAGE sql AS $$
   UPDATE nsf_FeatureGroup SET ItemOrder = "ItemOrder", IsValid = "IsValid",
-    FeatureGroupName = CASE WHEN "IsQuick" THEN FeatureGroupName ELSE replace("FeatureGroupName", '''''', '''') END,
-    Description = CASE WHEN "IsQuick" THEN Description ELSE replace("Description", '''''', '''') END
+    FeatureGroupName = CASE WHEN "IsQuick" THEN FeatureGroupName ELSE "FeatureGroupName" END,
+    Description = CASE WHEN "IsQuick" THEN Description ELSE "Description" END
   WHERE FeatureGroupID = "FeatureGroupID" $$;
 CREATE TABLE nsf_FeatureItem (FeatureID integer PRIMARY KEY, FeatureGroupID integer NOT NULL DEFAULT 0, FeatureName text NOT NULL DEFAULT '',
   DataType integer NOT NULL DEFAULT 0, Description text NOT NULL DEFAULT '', SelectType integer NOT NULL DEFAULT 0, IsSearch boolean NOT NULL DEFAULT false,
@@ -124,9 +123,9 @@ CREATE FUNCTION nsf_Feature_AddFeatureItem("FeatureID" integer, "FeatureGroupID"
 CREATE FUNCTION nsf_Feature_UpdateFeatureItem("FeatureID" integer, "FeatureName" text, "DataType" integer, "Description" text, "SelectType" integer,
   "IsSearch" boolean, "IsValid" boolean, "ItemOrder" integer, "IsQuick" boolean) RETURNS void LANGUAGE sql AS $$
   UPDATE nsf_FeatureItem SET ItemOrder = "ItemOrder", IsValid = "IsValid",
-    FeatureName = CASE WHEN "IsQuick" THEN FeatureName ELSE replace("FeatureName", '''''', '''') END,
+    FeatureName = CASE WHEN "IsQuick" THEN FeatureName ELSE "FeatureName" END,
     DataType = CASE WHEN "IsQuick" THEN DataType ELSE "DataType" END,
-    Description = CASE WHEN "IsQuick" THEN Description ELSE replace("Description", '''''', '''') END,
+    Description = CASE WHEN "IsQuick" THEN Description ELSE "Description" END,
     SelectType = CASE WHEN "IsQuick" THEN SelectType ELSE "SelectType" END,
     IsSearch = CASE WHEN "IsQuick" THEN IsSearch ELSE "IsSearch" END
   WHERE FeatureID = "FeatureID" $$;
@@ -136,9 +135,9 @@ CREATE FUNCTION nsf_Feature_GetFeatureSelectList("FeatureID" integer) RETURNS SE
   SELECT * FROM nsf_FeatureSelect WHERE FeatureID = "FeatureID" ORDER BY FeatureSelectID $$;
 CREATE FUNCTION nsf_Feature_AddFeatureSelect("FeatureSelectID" integer, "FeatureID" integer, "FeatureValue" text, "IsValid" boolean)
   RETURNS void LANGUAGE sql AS $$
-  INSERT INTO nsf_FeatureSelect VALUES ("FeatureSelectID", "FeatureID", replace("FeatureValue", '''''', ''''), "IsValid") $$;
+  INSERT INTO nsf_FeatureSelect VALUES ("FeatureSelectID", "FeatureID", "FeatureValue", "IsValid") $$;
 CREATE FUNCTION nsf_Feature_UpdateFeatureSelect("FeatureSelectID" integer, "FeatureValue" text, "IsValid" boolean) RETURNS void LANGUAGE sql AS $$
-  UPDATE nsf_FeatureSelect SET FeatureValue = replace("FeatureValue", '''''', ''''), IsValid = "IsValid" WHERE FeatureSelectID = "FeatureSelectID" $$;
+  UPDATE nsf_FeatureSelect SET FeatureValue = "FeatureValue", IsValid = "IsValid" WHERE FeatureSelectID = "FeatureSelectID" $$;
 
 -- Currency
 CREATE TABLE nsf_Currency (CurrencyID integer PRIMARY KEY, Code text NOT NULL DEFAULT '', Description text NOT NULL DEFAULT '');

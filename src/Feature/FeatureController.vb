@@ -81,10 +81,9 @@ Namespace Feature
             Dim newfeatureGroupID As Integer = Globals.GetKeys("FeatureGroupID", "")
 
             db.AddInParameter(dbCommand, "@FeatureGroupID", DbType.Int32, newfeatureGroupID)
-            ' Every single quote is doubled before the value is bound, e.g. O'Neil is sent as
-            ' O''Neil. A FeatureGroupName or Description set to Nothing throws here.
-            db.AddInParameter(dbCommand, "@FeatureGroupName", DbType.String, produtFeaturGroupInfo.FeatureGroupName.Replace("'", "''"))
-            db.AddInParameter(dbCommand, "@Description", DbType.String, produtFeaturGroupInfo.Description.Replace("'", "''"))
+            ' The texts are bound as parameters and sent as typed.
+            db.AddInParameter(dbCommand, "@FeatureGroupName", DbType.String, produtFeaturGroupInfo.FeatureGroupName)
+            db.AddInParameter(dbCommand, "@Description", DbType.String, produtFeaturGroupInfo.Description)
             db.AddInParameter(dbCommand, "@ItemOrder", DbType.Int32, produtFeaturGroupInfo.ItemOrder)
             db.AddInParameter(dbCommand, "@IsValid", DbType.Boolean, produtFeaturGroupInfo.IsValid)
 
@@ -100,11 +99,10 @@ Namespace Feature
             Dim db As Database = DatabaseFactory.CreateDatabase()
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_Feature_UpdateFeatureGroup")
 
-            ' The same quote doubling as on add is applied, so both paths hand the procedure text
-            ' in the same form.
+            ' The texts are sent as typed, as on add.
             db.AddInParameter(dbCommand, "@FeatureGroupID", DbType.Int32, produtFeaturGroupInfo.FeatureGroupID)
-            db.AddInParameter(dbCommand, "@FeatureGroupName", DbType.String, produtFeaturGroupInfo.FeatureGroupName.Replace("'", "''"))
-            db.AddInParameter(dbCommand, "@Description", DbType.String, produtFeaturGroupInfo.Description.Replace("'", "''"))
+            db.AddInParameter(dbCommand, "@FeatureGroupName", DbType.String, produtFeaturGroupInfo.FeatureGroupName)
+            db.AddInParameter(dbCommand, "@Description", DbType.String, produtFeaturGroupInfo.Description)
             db.AddInParameter(dbCommand, "@ItemOrder", DbType.Int32, produtFeaturGroupInfo.ItemOrder)
             db.AddInParameter(dbCommand, "@IsValid", DbType.Boolean, produtFeaturGroupInfo.IsValid)
             ' IsQuick is only forwarded to the procedure. This method does nothing else with it.
@@ -203,11 +201,10 @@ Namespace Feature
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_Feature_UpdateFeatureItem")
 
             db.AddInParameter(dbCommand, "@FeatureID", DbType.Int32, featureItem.FeatureID)
-            ' Quotes are doubled as in UpdataFeatureGroup, e.g. 5'' stays 5'''' after doubling. A
-            ' FeatureName or Description of Nothing throws here.
-            db.AddInParameter(dbCommand, "@FeatureName", DbType.String, featureItem.FeatureName.Replace("'", "''"))
+            ' The texts are sent as typed, as AddFeaturItem sends them.
+            db.AddInParameter(dbCommand, "@FeatureName", DbType.String, featureItem.FeatureName)
             db.AddInParameter(dbCommand, "@DataType", DbType.Int32, featureItem.DataType)
-            db.AddInParameter(dbCommand, "@Description", DbType.String, featureItem.Description.Replace("'", "''"))
+            db.AddInParameter(dbCommand, "@Description", DbType.String, featureItem.Description)
             db.AddInParameter(dbCommand, "@SelectType", DbType.Int32, featureItem.SelectType)
             db.AddInParameter(dbCommand, "@IsSearch", DbType.Boolean, featureItem.IsSearch)
             db.AddInParameter(dbCommand, "@IsValid", DbType.Boolean, featureItem.IsValid)
@@ -253,7 +250,7 @@ Namespace Feature
 
             db.AddInParameter(dbCommand, "@FeatureSelectID", DbType.Int32, newFeatureSeletID)
             db.AddInParameter(dbCommand, "@FeatureID", DbType.Int32, featureID)
-            db.AddInParameter(dbCommand, "@FeatureValue ", DbType.String, featureValue.Replace("'", "''"))
+            db.AddInParameter(dbCommand, "@FeatureValue ", DbType.String, featureValue)
             db.AddInParameter(dbCommand, "@IsValid ", DbType.Boolean, isValid)
             db.ExecuteNonQuery(dbCommand)
         End Sub
@@ -268,8 +265,7 @@ Namespace Feature
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_Feature_UpdateFeatureSelect")
 
             db.AddInParameter(dbCommand, "@FeatureSelectID", DbType.Int32, featuerSelectID)
-            ' A featureValue of Nothing throws on Replace before any database call is made.
-            db.AddInParameter(dbCommand, "@FeatureValue", DbType.String, featureValue.Replace("'", "''"))
+            db.AddInParameter(dbCommand, "@FeatureValue", DbType.String, featureValue)
             db.AddInParameter(dbCommand, "@IsValid", DbType.Boolean, isValid)
             db.ExecuteNonQuery(dbCommand)
         End Sub

@@ -21,9 +21,10 @@ Public Class ProductBookmarkController
         Else
             newCookie = HttpContext.Current.Request.Cookies("productBookmark")
         End If
-        Dim cookieValue As String = String.Format("{0}|{1}", productID.ToString, productName)
+        Dim cookieValue As String = String.Format("{0}|{1}", productID.ToString, HttpUtility.UrlEncode(productName))
         ' Keyed by product ID, so adding the same product again overwrites its entry instead of
-        ' duplicating it. Add(42, "Mug") stores key "42" with value "42|Mug".
+        ' duplicating it. Add(42, "Mug") stores key "42" with value "42|Mug". The name is URL-encoded,
+        ' so an "&", "=" or "|" in it stays inside its entry.
         newCookie.Values(productID.ToString) = cookieValue
         ' Changes reach the browser only by sending the cookie back in the response. With no
         ' Expires set, it lasts for the browser session.
@@ -71,7 +72,10 @@ Public Class ProductBookmarkController
                 Return Nothing
             End If
             Dim splitData() As String = cookieCol.Values(i).Split(CChar("|"))
-            items.Add(CInt(splitData(0)), splitData(1))
+            Dim productID As Integer
+            ' An entry that is not "id|name", as a cookie the client changed may hold, also gives Nothing.
+            If splitData.Length <> 2 OrElse Not Integer.TryParse(splitData(0), productID) Then Return Nothing
+            items.Add(productID, HttpUtility.UrlDecode(splitData(1)))
         Next
         Return items
     End Function

@@ -217,7 +217,7 @@ Public Class ProductController
 
         dbCommand = db.GetStoredProcCommand("nsf_Product_GetAttributeXML")
         db.AddInParameter(dbCommand, "@ProductID", DbType.Int32, productID)
-        Return db.ExecuteScalar(dbCommand).ToString().Length > 0
+        Return Convert.ToString(db.ExecuteScalar(dbCommand)).Length > 0
     End Function
 
     Public Shared Function GetProductFeatureList(ByVal productID As Integer) As List(Of ProductFeatureInfo)

@@ -228,6 +228,7 @@ Namespace User
 
             Dim objUser As UserInfo = GetUser(CStr(UserId))
             Dim deleted As Boolean = True
+            If objUser Is Nothing Then Return False
 
             If objUser.UserType = UserType.Administrator Then
                 deleted = deleteAdmin

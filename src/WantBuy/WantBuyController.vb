@@ -295,9 +295,12 @@ Namespace WantBuy
 #End Region
 #Region "获取订单号码"
 
+        Private Shared ReadOnly ran As Random = New Random()
         Private Function GetWantBuyNumber() As String
-            Dim ran As Random = New Random()
-            Return Now.ToString("yyyyMMddHHmmss") + ran.Next(0, 9999).ToString("####0000")
+            ' One shared generator, so wants added in the same tick get different numbers.
+            SyncLock ran
+                Return Now.ToString("yyyyMMddHHmmss") + ran.Next(0, 9999).ToString("####0000")
+            End SyncLock
         End Function
 #End Region
 

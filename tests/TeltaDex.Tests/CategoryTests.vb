@@ -71,7 +71,8 @@ Public Class CategoryTests
         Dim childID As Integer = CInt(page.Request("child"))
         Return New Object() {CategoryController.GetCategoryName(childID), CategoryController.GetCategoryFatherID(childID),
             CategoryController.GetCategoryFatherID(-1), CategoryController.GetSubCategoryTable(topID).Rows.Count,
-            CategoryController.GetNSubCatbyCategory(topID), CategoryController.GetTreeTable() Is CategoryController.GetTreeTable()}
+            CategoryController.GetNSubCatbyCategory(topID), CategoryController.GetTreeTable() Is CategoryController.GetTreeTable(),
+            CategoryController.GetCategoryName(-99), CategoryController.GetCategoryFatherID(-99)}
     End Function
 
     <Fact>
@@ -80,7 +81,8 @@ Public Class CategoryTests
         Dim childID As Integer = NewCategory("Jazz", topID, 1)
         NewCategory("Blues", topID, 2)
         Dim answer As Object() = WebHost.Instance.Run(AddressOf CachedTree, String.Format("top={0}&child={1}", topID, childID))
-        Assert.Equal(New Object() {"Jazz", topID, -1, 2, 2, True}, answer)
+        ' An id that is not in the tree has no name and father 0.
+        Assert.Equal(New Object() {"Jazz", topID, -1, 2, 2, True, "", 0}, answer)
     End Sub
 
     Private Shared Function FilledList(ByVal page As Page) As Object

@@ -142,7 +142,7 @@ Public Class CustomerTests
         Dim shop As ShopSetting = ShopSetting.Instance
         Dim loaded As String = shop.ShopName & "|" & shop.Telphone
         shop.ShopName = "Corner shop"
-        shop.Telphone = 5551234
+        shop.Telphone = "01012345678"
         shop.Save()
         Dim again As New ShopSetting()
         Return New String() {loaded, again.ShopName & "|" & again.Telphone & "|" & again.LargeImage_Width, IO.File.ReadAllText(page.Server.MapPath("~/ShopSettings.config"))}
@@ -152,8 +152,9 @@ Public Class CustomerTests
     Public Sub ShopSettingsLoadFromTheSettingsFileAndSaveBackToIt()
         Dim answer As String() = WebHost.Instance.Run(AddressOf Settings)
         Assert.Equal("TeltaDex|0", answer(0))
-        Assert.Equal("Corner shop|5551234|400", answer(1))
-        Assert.Contains("<Telphone>5551234</Telphone>", answer(2))
+        ' An eleven-digit telephone number is kept whole, leading zero included.
+        Assert.Equal("Corner shop|01012345678|400", answer(1))
+        Assert.Contains("<Telphone>01012345678</Telphone>", answer(2))
         Assert.DoesNotContain("<Instance>", answer(2))
     End Sub
 

@@ -7,7 +7,7 @@ Public Class FeatureTests
         Dim controller As New FeatureController()
         Dim groupID As Integer = controller.AddFeatureGroup(New FeatureGroupInfo With {.FeatureGroupName = "Men's sizes", .Description = "sizes", .ItemOrder = 3, .IsValid = True})
         Dim group As FeatureGroupInfo = controller.GetFeatureGroup(groupID)
-        ' Text is read back as typed, though the controller doubles its apostrophes.
+        ' Text is read back as typed.
         Assert.Equal("Men's sizes", group.FeatureGroupName)
         Assert.Equal("Men's sizes", controller.GetFeatureGroupName(groupID))
         Assert.Equal("", controller.GetFeatureGroupName(-99))

@@ -214,7 +214,7 @@ Public Class ProductTests
                 controller.Clear()
             Case "empty"
                 Dim cookie As New System.Web.HttpCookie("productBookmark")
-                cookie.Values("9") = ""
+                cookie.Values("9") = page.Request("value")
                 page.Request.Cookies.Set(cookie)
         End Select
         Dim items As Dictionary(Of Integer, String) = controller.GetItems()
@@ -232,8 +232,12 @@ Public Class ProductTests
         Assert.Equal("7=Cup", host.Run(AddressOf Bookmarks, "step=list"))
         Assert.Equal("", host.Run(AddressOf Bookmarks, "step=clear"))
         Assert.Equal("", host.Run(AddressOf Bookmarks, "step=list"))
-        ' An empty entry in the cookie reads as no bookmarks at all.
-        Assert.Equal("none", host.Run(AddressOf Bookmarks, "step=empty"))
+        ' A name may hold the cookie's own separators.
+        host.Run(AddressOf Bookmarks, "step=add&id=5&name=" & Uri.EscapeDataString("Tea & cake = 2|3"))
+        Assert.Equal("5=Tea & cake = 2|3", host.Run(AddressOf Bookmarks, "step=list"))
+        ' An empty or malformed entry in the cookie reads as no bookmarks at all.
+        Assert.Equal("none", host.Run(AddressOf Bookmarks, "step=empty&value="))
+        Assert.Equal("none", host.Run(AddressOf Bookmarks, "step=empty&value=x"))
     End Sub
 
 End Class

@@ -21,9 +21,11 @@ Public Class ShopSetting
     ''' </summary>
     Public Shared ReadOnly Property Instance() As ShopSetting
         Get
-            If IsNothing(ShopSetting._Instance) Then
-                ShopSetting._Instance = New ShopSetting()
-            End If
+            SyncLock GetType(ShopSetting)
+                If IsNothing(ShopSetting._Instance) Then
+                    ShopSetting._Instance = New ShopSetting()
+                End If
+            End SyncLock
 
             Return ShopSetting._Instance
         End Get
@@ -47,7 +49,7 @@ Public Class ShopSetting
     Private _WebSiteURL As String
     Private _WebsiteTitle As String
     Private _LinkPerson As String
-    Private _Telphone As Integer
+    Private _Telphone As String
     Private _MobilePhone As String
     Private _Email As String
     Private _PostCode As String
@@ -123,11 +125,11 @@ Public Class ShopSetting
         End Set
     End Property
 
-    Public Property Telphone() As Integer
+    Public Property Telphone() As String
         Get
             Return Me._Telphone
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As String)
             Me._Telphone = value
         End Set
     End Property
@@ -336,8 +338,6 @@ Public Class ShopSetting
                             Exit While
                         Case "System.Int32"
                             ' Empty or non-numeric text throws here and aborts the whole load.
-                            ' Telphone is an Int32, so a number above 2147483647, such as any
-                            ' 11-digit phone number, overflows.
                             propInfo.SetValue(Me, Int32.Parse(value), Nothing)
                             Exit While
                         Case "System.DateTime"
