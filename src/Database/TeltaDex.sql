@@ -381,8 +381,8 @@ CREATE FUNCTION nsf_Order_GetOrderDetailList("OrderID" integer) RETURNS TABLE(Or
   SELECT d.*, coalesce(p.ProductName, '') FROM nsf_OrderDetail d LEFT JOIN nsf_Product p ON p.ProductID = d.ProductID
   WHERE d.OrderID = "OrderID" ORDER BY d.OrderDetailID $$;
 CREATE TABLE nsf_OrderNote (NoteID integer PRIMARY KEY, OrderID integer NOT NULL, Note text NOT NULL DEFAULT '', OrderStatus integer NOT NULL DEFAULT 0,
-  Date date NOT NULL DEFAULT current_date, Action integer NOT NULL DEFAULT 0);
-CREATE FUNCTION nsf_Order_AddOrderNote("NoteID" integer, "OrderID" integer, "Note" text, "OrderStatus" integer, "Date" date, "Action" integer)
+  Date timestamp NOT NULL DEFAULT now(), Action integer NOT NULL DEFAULT 0);
+CREATE FUNCTION nsf_Order_AddOrderNote("NoteID" integer, "OrderID" integer, "Note" text, "OrderStatus" integer, "Date" timestamp, "Action" integer)
   RETURNS void LANGUAGE sql AS $$
   INSERT INTO nsf_OrderNote VALUES ("NoteID", "OrderID", coalesce("Note", ''), "OrderStatus", "Date", "Action") $$;
 CREATE FUNCTION nsf_Order_GetOrderNoteList("WhereCondition" text, "OrderByExpression" text) RETURNS SETOF nsf_OrderNote LANGUAGE sql AS $$
@@ -417,11 +417,15 @@ CREATE FUNCTION nsf_Coupon_AddCoupon("CouponID" integer, "Amount" numeric, "Cate
   RETURNS void LANGUAGE sql AS $$
   INSERT INTO nsf_Coupon VALUES ("CouponID", coalesce("Coupon", ''), "Discount", "CouponType", "Amount", "CategoryID", "ProductID", "Times", "TimesUsed",
     "StartDate", "ExpireDate", "Status", "WithSubCat") $$;
--- UpdateCoupon sends the new status under the name CouponName.
-CREATE FUNCTION nsf_Coupon_UpdateCoupon("CouponID" integer, "CouponName" integer) RETURNS void LANGUAGE sql AS $$
-  UPDATE nsf_Coupon SET Status = "CouponName" WHERE CouponID = "CouponID" $$;
+CREATE FUNCTION nsf_Coupon_UpdateCoupon("CouponID" integer, "Amount" numeric, "CategoryID" integer, "Coupon" text, "CouponType" integer, "Discount" numeric,
+  "ExpireDate" date, "ProductID" integer, "StartDate" date, "Status" integer, "Times" integer, "TimesUsed" integer, "WithSubCat" boolean)
+  RETURNS void LANGUAGE sql AS $$
+  UPDATE nsf_Coupon SET Coupon = coalesce("Coupon", ''), Discount = "Discount", CouponType = "CouponType", Amount = "Amount", CategoryID = "CategoryID",
+    ProductID = "ProductID", Times = "Times", TimesUsed = "TimesUsed", StartDate = "StartDate", ExpireDate = "ExpireDate", Status = "Status",
+    WithSubCat = "WithSubCat" WHERE CouponID = "CouponID" $$;
 CREATE FUNCTION nsf_Coupon_DeleteCoupon("CouponID" integer) RETURNS void LANGUAGE sql AS $$ DELETE FROM nsf_Coupon WHERE CouponID = "CouponID" $$;
-CREATE FUNCTION nsf_Coupon_GetCouponList() RETURNS SETOF nsf_Coupon LANGUAGE sql AS $$ SELECT * FROM nsf_Coupon ORDER BY CouponID $$;
+CREATE FUNCTION nsf_Coupon_GetCouponList("CouponID" integer) RETURNS SETOF nsf_Coupon LANGUAGE sql AS $$
+  SELECT * FROM nsf_Coupon WHERE CouponID = "CouponID" $$;
 
 -- Shipping: regions, methods (region and payment ids kept as ",3,5,"), fee formulas and their links to regions.
 CREATE TABLE nsf_ShippingRegion (ShippingRegionID integer PRIMARY KEY, Name text NOT NULL DEFAULT '', RegionDescription text NOT NULL DEFAULT '',
@@ -519,16 +523,14 @@ CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialType("OfferID" integer, "Condition
 -- Switches the offer between available (0) and unavailable (1).
 CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialStatus("OfferID" integer) RETURNS void LANGUAGE sql AS $$
   UPDATE nsf_SpecialOffer SET Status = CASE WHEN Status = 0 THEN 1 ELSE 0 END WHERE OfferID = "OfferID" $$;
--- The promo texts and the updated title come with each apostrophe doubled; they are stored as typed.
 CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialOfferPromo("OfferID" integer, "ShortPromoImage" text, "ShortPromoText" text, "DetailedPromo" text)
   RETURNS void LANGUAGE sql AS $$
-  UPDATE nsf_SpecialOffer SET ShortPromoImage = replace("ShortPromoImage", '''''', ''''), ShortPromoText = replace("ShortPromoText", '''''', ''''),
-    Detailedpromo = replace("DetailedPromo", '''''', '''')
+  UPDATE nsf_SpecialOffer SET ShortPromoImage = "ShortPromoImage", ShortPromoText = "ShortPromoText", Detailedpromo = "DetailedPromo"
   WHERE OfferID = "OfferID" $$;
 -- A date left out keeps its value.
 CREATE FUNCTION nsf_SpecialOffer_UpdateSpecialOffer("OfferID" integer, "IsValid" boolean, "Title" text, "IsDisplayShortPromo" boolean,
   "StartDate" date DEFAULT NULL, "EndDate" date DEFAULT NULL) RETURNS void LANGUAGE sql AS $$
-  UPDATE nsf_SpecialOffer SET IsValid = "IsValid", Title = replace("Title", '''''', ''''), IsDisplayShortPromo = "IsDisplayShortPromo",
+  UPDATE nsf_SpecialOffer SET IsValid = "IsValid", Title = "Title", IsDisplayShortPromo = "IsDisplayShortPromo",
     StartDate = coalesce("StartDate", StartDate), EndDate = coalesce("EndDate", EndDate) WHERE OfferID = "OfferID" $$;
 CREATE FUNCTION nsf_SpecialOffer_DeleteSpecialOffer("OfferID" integer) RETURNS void LANGUAGE sql AS $$
   DELETE FROM nsf_SpecialOfferProducts WHERE OfferID = "OfferID";

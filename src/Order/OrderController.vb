@@ -102,12 +102,14 @@ Public Class OrderController
 #End Region
 
 #Region "Order Process"
+    Private Shared ReadOnly rand As New Random()
     Private Shared Function GetCurrentTimeOrder() As String
-        Dim rand As New Random()
         ' The result is 14 digits of local time followed by a 4-digit suffix. Next(0, 9999) yields
         ' 0 to 9998, and the format pads with zeros, so 7 becomes "0007" and the result is always
-        ' 18 characters.
-        Return Now.ToString("yyyyMMddHHmmss") & rand.Next(0, 9999).ToString("####0000")
+        ' 18 characters. One shared generator, so orders made in the same tick get different suffixes.
+        SyncLock rand
+            Return Now.ToString("yyyyMMddHHmmss") & rand.Next(0, 9999).ToString("####0000")
+        End SyncLock
     End Function
     Public Shared Function GetNotProcessedOrder() As Integer
         ' Counts the orders whose status is stored as 0.
@@ -198,7 +200,7 @@ Public Class OrderController
             Case OrderStatus.Cancelled, OrderStatus.Completed, OrderStatus.Refunded
             Case OrderStatus.Confirmed
                 list.Add(OrderAction.B_Cancel)
-                list.Add(OrderAction.S_Complete)
+                list.Add(OrderAction.Pay)
             Case OrderStatus.PaymentReceived
                 list.Add(OrderAction.B_Cancel)
             Case OrderStatus.Shipped
@@ -493,7 +495,7 @@ Public Class OrderController
         provider.AddInParameter(cmd, "@OrderID", DbType.Int32, note.OrderID)
         provider.AddInParameter(cmd, "@Note", DbType.String, note.Note)
         provider.AddInParameter(cmd, "@OrderStatus", DbType.Int32, CInt(note.OrderStatus))
-        provider.AddInParameter(cmd, "@Date", DbType.Date, note.NoteDate)
+        provider.AddInParameter(cmd, "@Date", DbType.DateTime, note.NoteDate)
         provider.AddInParameter(cmd, "@Action", DbType.Int32, CInt(note.Action))
         provider.ExecuteNonQuery(cmd)
 

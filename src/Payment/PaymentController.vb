@@ -89,6 +89,7 @@ Namespace Payment
 					sb.Append(String.Format(",{0}", id))
 				End If
 			Next
+			If sb.Length = 0 Then Return New List(Of PaymentMethodInfo)
 			Dim strWhere As String = String.Format("PaymentMethodID IN ({0})", sb.ToString.Substring(1))
 			db.AddInParameter(cmd, "@strWhere", DbType.String, strWhere)
 			Dim payMethodList As List(Of PaymentMethodInfo) = New List(Of PaymentMethodInfo)
@@ -128,7 +129,7 @@ Namespace Payment
 				Return ""
 			End If
 			For Each str As String In parameterValues.Keys
-				html.Append(String.Format("<input id=""{0}"" name=""{0}"" type=""hidden""  value=""{1}"">", str, parameterValues(str)))
+				html.Append(String.Format("<input id=""{0}"" name=""{0}"" type=""hidden""  value=""{1}"">", str, System.Net.WebUtility.HtmlEncode(parameterValues(str))))
 			Next
 			html.Append("</form>")
 			html.Append("<script language=""JavaScript"">document.paymentpost.submit();</script>")

@@ -33,12 +33,8 @@ Public Class pmAlipay
         For i = 0 To sortedKeys.Length - 1
             If page.Request.Form(sortedKeys(i)) <> "" And _
             sortedKeys(i) <> "sign" And sortedKeys(i) <> "sign_type" Then
-                If i = sortedKeys.Length - 1 Then
-                    kvl &= sortedKeys(i) & "=" & page.Request.Form(sortedKeys(i))
-                Else
-                    kvl &= sortedKeys(i) & "=" & page.Request.Form(sortedKeys(i)) & "&"
-
-                End If
+                If kvl <> "" Then kvl &= "&"
+                kvl &= sortedKeys(i) & "=" & page.Request.Form(sortedKeys(i))
             End If
         Next
         ' 拼接上KEY
@@ -49,7 +45,8 @@ Public Class pmAlipay
         Dim Md5 As String = page.Request.Form("sign")
 
         ' 两个条件必须同时成立 (验证通过, md5值等于签名返回信息) 
-        If (mysign = Md5 And veryfy_result = "true") Then
+        ' A notice for a trade still waiting for payment, or closed, is no payment.
+        If (mysign = Md5 And veryfy_result = "true" And trade_status <> "WAIT_BUYER_PAY" And trade_status <> "TRADE_CLOSED") Then
             ' 自己的处理过程
             Dim transactionInfo As New Order.OrderTransactionInfo()
             transactionInfo.Amount = CDec(total_fee)
@@ -188,14 +185,15 @@ Public Class pmAlipay
         Try
             Dim myReq As System.Net.HttpWebRequest = DirectCast(System.Net.HttpWebRequest.Create(a_strUrl), System.Net.HttpWebRequest)
             myReq.Timeout = timeout
-            Dim HttpWResp As System.Net.HttpWebResponse = DirectCast(myReq.GetResponse(), System.Net.HttpWebResponse)
-            Dim myStream As IO.Stream = HttpWResp.GetResponseStream()
-            Dim sr As New IO.StreamReader(myStream, System.Text.Encoding.Default)
-            Dim strBuilder As New System.Text.StringBuilder()
-            Do While sr.Peek() <> -1
-                strBuilder.Append(sr.ReadLine())
-            Loop
-            strResult = strBuilder.ToString()
+            Using HttpWResp As System.Net.HttpWebResponse = DirectCast(myReq.GetResponse(), System.Net.HttpWebResponse)
+                Dim myStream As IO.Stream = HttpWResp.GetResponseStream()
+                Dim sr As New IO.StreamReader(myStream, System.Text.Encoding.Default)
+                Dim strBuilder As New System.Text.StringBuilder()
+                Do While sr.Peek() <> -1
+                    strBuilder.Append(sr.ReadLine())
+                Loop
+                strResult = strBuilder.ToString()
+            End Using
         Catch exp As Exception
             strResult = "错误：" & exp.Message
         End Try

@@ -88,8 +88,8 @@ Public Class pmChinaBank
         parameters.Add("v_amount", v_amount)
         parameters.Add("v_moneytype", v_moneytype)
         parameters.Add("v_url", v_url)
-        parameters.Add("remark1", v_url)
-        parameters.Add("remark2", v_url)
+        parameters.Add("remark1", remark1)
+        parameters.Add("remark2", remark)
 
         Return controller.WriteSendString(url, parameters)
     End Function

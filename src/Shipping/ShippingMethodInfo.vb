@@ -148,13 +148,13 @@ Namespace Shipping
   ''' <summary>
   ''' Gives an array view over ShippingRegionIDs, which is stored with a comma on each side of every
   ''' ID. The getter reads the field directly, so it throws NullReferenceException if the field was
-  ''' never set. It returns Nothing for an empty string.
+  ''' never set. It returns Nothing for an empty string or a lone comma (no IDs).
   ''' </summary>
   Public Property ShippingRegionCollection() As [String]()
 
    Get
 
-    If _shippingregionids.Length = 0 Then
+    If _shippingregionids.Length <= 1 Then
      Return Nothing
     End If
     Dim tmplist As String = _shippingregionids.Substring(1, _shippingregionids.Length - 2)
@@ -178,11 +178,10 @@ Namespace Shipping
 
    Get
 
-    If _PaymentMethodIDs.Length = 0 Then
+    If _PaymentMethodIDs.Length <= 1 Then
      Return Nothing
     End If
-    ' Strips the first and last character before splitting, so ",3,5," yields {"3","5"}. A
-    ' one-character value makes Substring throw ArgumentOutOfRangeException.
+    ' Strips the first and last character before splitting, so ",3,5," yields {"3","5"}.
     Dim tmplist As String = _PaymentMethodIDs.Substring(1, _PaymentMethodIDs.Length - 2)
     Return tmplist.Split(New Char() {","c})
    End Get

@@ -23,7 +23,7 @@ Namespace SpecialOffer
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_SpecialOffer_AddSpecialOffer")
             db.AddInParameter(dbCommand, "@OfferID", DbType.Int32, iOfferID)
             db.AddInParameter(dbCommand, "@Title", DbType.String, title.Replace("'", "'"))
-            db.ExecuteReader(dbCommand)
+            db.ExecuteNonQuery(dbCommand)
             Return iOfferID
 
         End Function
@@ -161,11 +161,10 @@ Namespace SpecialOffer
             Dim db As Database = DatabaseFactory.CreateDatabase()
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_SpecialOffer_UpdateSpecialOfferPromo")
             db.AddInParameter(dbCommand, "@OfferID", DbType.Int32, offerID)
-            ' Each apostrophe is doubled before binding, so O'Neil is sent as O''Neil. Any of the
-            ' three texts being Nothing throws before the command runs.
-            db.AddInParameter(dbCommand, "@ShortPromoImage", DbType.String, ShortPromoImage.Replace("'", "''"))
-            db.AddInParameter(dbCommand, "@ShortPromoText", DbType.String, ShortPromoText.Replace("'", "''"))
-            db.AddInParameter(dbCommand, "@DetailedPromo", DbType.String, DetailedPromo.Replace("'", "''"))
+            ' The texts are bound as parameters and sent as typed.
+            db.AddInParameter(dbCommand, "@ShortPromoImage", DbType.String, ShortPromoImage)
+            db.AddInParameter(dbCommand, "@ShortPromoText", DbType.String, ShortPromoText)
+            db.AddInParameter(dbCommand, "@DetailedPromo", DbType.String, DetailedPromo)
             db.ExecuteNonQuery(dbCommand)
         End Sub
         ''' <summary>
@@ -183,8 +182,8 @@ Namespace SpecialOffer
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_SpecialOffer_UpdateSpecialOffer")
             db.AddInParameter(dbCommand, "@OfferID", DbType.Int32, offerID)
             db.AddInParameter(dbCommand, "@IsValid", DbType.Boolean, isValid)
-            ' The title gets the same apostrophe doubling as the promo texts.
-            db.AddInParameter(dbCommand, "@Title", DbType.String, title.Replace("'", "''"))
+            ' The title is sent as typed, as CreateSpecialOffer sends it.
+            db.AddInParameter(dbCommand, "@Title", DbType.String, title)
             db.AddInParameter(dbCommand, "@IsDisplayShortPromo", DbType.Boolean, isDisplayShortPromo)
             ' Date.MinValue means "not given". The parameter is then left out, so the procedure
             ' decides what happens to that date. This applies to both start and end.

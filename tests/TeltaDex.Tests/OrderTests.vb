@@ -56,11 +56,13 @@ Public Class OrderTests
         Dim order As OrderInfo = NewOrder(1, 1D)
         Dim first As New OrderNoteInfo With {.OrderID = order.OrderID, .Note = "placed", .OrderStatus = OrderStatus.Created, .NoteDate = New Date(2026, 1, 1), .Action = OrderAction.CustomerNote}
         OrderController.AddOrderNote(first)
-        OrderController.AddOrderNote(New OrderNoteInfo With {.OrderID = order.OrderID, .Note = "paid", .OrderStatus = OrderStatus.PaymentReceived, .NoteDate = New Date(2026, 1, 2), .Action = OrderAction.Pay})
+        OrderController.AddOrderNote(New OrderNoteInfo With {.OrderID = order.OrderID, .Note = "paid", .OrderStatus = OrderStatus.PaymentReceived, .NoteDate = New Date(2026, 1, 1, 18, 0, 0), .Action = OrderAction.Pay})
+        OrderController.AddOrderNote(New OrderNoteInfo With {.OrderID = order.OrderID, .Note = "asked", .OrderStatus = OrderStatus.Created, .NoteDate = New Date(2026, 1, 1, 9, 0, 0), .Action = OrderAction.AdminNote})
         Assert.True(first.NoteID > 0)
         Dim all As List(Of OrderNoteInfo) = OrderController.GetOrderNoteList(order.OrderID, New OrderAction() {})
-        Assert.Equal({"placed", "paid"}, all.Select(Function(n) n.Note))
-        Assert.Equal(OrderAction.Pay, all(1).Action)
+        ' Notes of one day keep their time and come in its order.
+        Assert.Equal({"placed", "asked", "paid"}, all.Select(Function(n) n.Note))
+        Assert.Equal(New Object() {OrderAction.Pay, New Date(2026, 1, 1, 18, 0, 0)}, New Object() {all(2).Action, all(2).NoteDate})
         ' Notes are chosen by their Action column, not by the status they were written under.
         Assert.Equal({"placed"}, OrderController.GetOrderNoteList(order.OrderID, {OrderAction.CustomerNote}).Select(Function(n) n.Note))
         Assert.Empty(OrderController.GetOrderNoteList(order.OrderID, {OrderAction.View}))
@@ -70,6 +72,8 @@ Public Class OrderTests
     Public Sub ActionsAndPaymentFollowTheOrderStatus()
         Assert.Equal({OrderAction.ViewDetail, OrderAction.B_Review, OrderAction.B_Cancel, OrderAction.B_Modify}, OrderController.GetOrderActionsForUser(OrderStatus.Created).ToArray())
         Assert.Equal({OrderAction.ViewDetail, OrderAction.B_Review, OrderAction.B_Received}, OrderController.GetOrderActionsForUser(OrderStatus.Shipped).ToArray())
+        ' A confirmed order waits for the buyer's payment; only the shop completes an order.
+        Assert.Equal({OrderAction.ViewDetail, OrderAction.B_Review, OrderAction.B_Cancel, OrderAction.Pay}, OrderController.GetOrderActionsForUser(OrderStatus.Confirmed).ToArray())
         Assert.Equal({OrderAction.ViewDetail, OrderAction.B_Review}, OrderController.GetOrderActionsForUser(OrderStatus.Completed).ToArray())
         Assert.Equal({OrderAction.ViewDetail, OrderAction.S_Cancel, OrderAction.S_Modify, OrderAction.S_Received}, OrderController.GetOrderActionsForAdmin(OrderStatus.Created).ToArray())
         Assert.Equal({OrderAction.ViewDetail, OrderAction.S_Cancel, OrderAction.S_Shipped}, OrderController.GetOrderActionsForAdmin(OrderStatus.PaymentReceived).ToArray())

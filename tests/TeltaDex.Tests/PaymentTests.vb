@@ -58,6 +58,8 @@ Public Class PaymentTests
                      "<input id=""a"" name=""a"" type=""hidden""  value=""1""></form><script language=""JavaScript"">document.paymentpost.submit();</script>",
                      controller.WriteSendString("http://pay/", values))
         Assert.Equal("", controller.WriteSendString("http://pay/", New Dictionary(Of String, String)))
+        ' A value is written HTML-encoded, so a quote or markup in it stays inside its field.
+        Assert.Contains("value=""Tea &quot;Oolong&quot; &lt;b&gt;""", controller.WriteSendString("http://pay/", New Dictionary(Of String, String) From {{"body", "Tea ""Oolong"" <b>"}}))
         Assert.Equal("<script language='javascript'>location='http://pay/?x=1'</script>", controller.WriteSendString("http://pay/?x=1"))
     End Sub
 
@@ -124,6 +126,9 @@ Public Class PaymentTests
         Gateway.Verify("n" & order.OrderID)
         Assert.Equal(order.OrderNumber & "|60|2|2026-06-07", WebHost.Instance.Run(AddressOf Recive, "PayType=2", form))
         Assert.Equal("none", WebHost.Instance.Run(AddressOf Recive, "PayType=2", form.Replace("total_fee=60", "total_fee=6")))
+        ' A genuine, signed notice of a trade that still waits for payment is no payment.
+        Dim unpaid As String = fields.Replace("TRADE_FINISHED", "WAIT_BUYER_PAY")
+        Assert.Equal("none", WebHost.Instance.Run(AddressOf Recive, "PayType=2", unpaid & "&sign=" & Hash(unpaid & method.MerchantKey, Encoding.GetEncoding("gb2312")) & "&sign_type=MD5"))
     End Sub
 
     <Fact>

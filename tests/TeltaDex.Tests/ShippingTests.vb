@@ -8,11 +8,16 @@ Public Class ShippingTests
         Dim controller As New CouponController()
         Dim id As Integer = controller.AddCoupon(New CouponInfo With {.Coupon = "SAVE5", .Discount = 5D, .Amount = 50D, .CouponType = CouponType.Amount,
             .Times = 3, .StartDate = New Date(2026, 1, 1), .ExpireDate = New Date(2026, 12, 31), .Status = CouponStatus.Available, .WithSubCat = True})
-        Dim coupon As CouponInfo = controller.GetCoupon(id).Single(Function(c) c.CouponID = id)
+        controller.AddCoupon(New CouponInfo With {.Coupon = "OTHER", .StartDate = New Date(2026, 1, 1), .ExpireDate = New Date(2026, 1, 1)})
+        ' GetCoupon gives the one coupon asked for.
+        Dim coupon As CouponInfo = controller.GetCoupon(id).Single()
         Assert.Equal(New Object() {"SAVE5", 5D, 3, New Date(2026, 12, 31), True}, New Object() {coupon.Coupon, coupon.Discount, coupon.Times, coupon.ExpireDate, coupon.WithSubCat})
         coupon.Status = CouponStatus.Used
+        coupon.Discount = 7D
+        coupon.ExpireDate = New Date(2027, 6, 30)
         controller.UpdateCoupon(coupon)
-        Assert.Equal(CouponStatus.Used, controller.GetCoupon(id).Single(Function(c) c.CouponID = id).Status)
+        coupon = controller.GetCoupon(id).Single()
+        Assert.Equal(New Object() {CouponStatus.Used, 7D, New Date(2027, 6, 30)}, New Object() {coupon.Status, coupon.Discount, coupon.ExpireDate})
         controller.DeleteCoupon(id)
         Assert.DoesNotContain(controller.GetCoupon(id), Function(c) c.CouponID = id)
     End Sub
@@ -41,6 +46,9 @@ Public Class ShippingTests
         method = controller.GetShippingMethod(id)
         Assert.Equal({"3", "15"}, method.ShippingRegionCollection)
         Assert.Equal({"7"}, method.PaymentMethodCollection)
+        ' No ids at all read back as Nothing.
+        Dim none As New ShippingMethodInfo With {.ShippingRegionCollection = {}, .PaymentMethodCollection = {}}
+        Assert.Equal(New Object() {Nothing, Nothing}, New Object() {none.ShippingRegionCollection, none.PaymentMethodCollection})
         Assert.Equal(ShippingType.EMS, method.ShippingType)
         Assert.Contains(controller.GetShippingMethodList(15), Function(m) m.ShippingMethodID = id)
         ' A region matches only as a whole id: region 5 is not in ",3,15,".

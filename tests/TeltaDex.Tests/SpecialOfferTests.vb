@@ -29,6 +29,14 @@ Public Class SpecialOfferTests
         Assert.Equal(SpecialOfferStatus.Unavailable, SpecialOfferController.GetSpecialOffer(id).Status)
         controller.DeleteSpecialOffer(id)
         Assert.Null(SpecialOfferController.GetSpecialOffer(id))
+
+        ' Each create hands its connection back, so ten offers need no ten more server connections.
+        Const connections As String = "SELECT count(*) FROM pg_stat_activity WHERE datname = 'teltadex'"
+        Dim before As Long = CLng(Sql.Execute(connections))
+        For i As Integer = 1 To 10
+            controller.CreateSpecialOffer("Offer " & i)
+        Next
+        Assert.InRange(CLng(Sql.Execute(connections)), 0, before + 4)
     End Sub
 
     <Fact>
