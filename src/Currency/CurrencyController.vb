@@ -32,13 +32,13 @@ Namespace Currency
             Dim db As Database = DatabaseFactory.CreateDatabase()
             Dim cmd As DbCommand = db.GetStoredProcCommand("nsf_Currency_GetCurrencyList")
 
-            Dim brandsList As List(Of CurrencyInfo) = New List(Of CurrencyInfo)
+            Dim currencyList As List(Of CurrencyInfo) = New List(Of CurrencyInfo)
             Using dr As IDataReader = db.ExecuteReader(cmd)
                 While dr.Read()
-                    brandsList.Add(FillCurrencyInfo(dr))
+                    currencyList.Add(FillCurrencyInfo(dr))
                 End While
             End Using
-            Return brandsList
+            Return currencyList
         End Function
 
         ''' <summary>

@@ -5,7 +5,7 @@ Namespace Currency
     ''' </summary>
     Public Class CurrencyInfo
 
-        Private _currencyD As Integer
+        Private _currencyID As Integer
         Private _code As String
         Private _Description As String
 
@@ -14,10 +14,10 @@ Namespace Currency
         ''' </summary>
         Public Property CurrencyID() As Integer
             Get
-                Return _currencyD
+                Return _currencyID
             End Get
             Set(value As Integer)
-                _currencyD = value
+                _currencyID = value
             End Set
         End Property
 

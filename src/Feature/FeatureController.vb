@@ -18,14 +18,14 @@ Namespace Feature
         Public Function GetFeatureGroupList() As List(Of FeatureGroupInfo)
             Dim db As Database = DatabaseFactory.CreateDatabase()
             Dim dbCommand = db.GetStoredProcCommand("nsf_Feature_GetFeatureGroupList")
-            Dim producproductFeatureGroupInfoList As List(Of FeatureGroupInfo) = New List(Of FeatureGroupInfo)()
+            Dim featureGroupList As List(Of FeatureGroupInfo) = New List(Of FeatureGroupInfo)()
 
             Using dr As IDataReader = db.ExecuteReader(dbCommand)
                 While dr.Read()
-                    producproductFeatureGroupInfoList.Add(FillFeatureGroupInfo(dr))
+                    featureGroupList.Add(FillFeatureGroupInfo(dr))
                 End While
             End Using
-            Return producproductFeatureGroupInfoList
+            Return featureGroupList
         End Function
 
         ''' <summary>
@@ -228,13 +228,13 @@ Namespace Feature
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_Feature_GetFeatureSelectList")
             db.AddInParameter(dbCommand, "@FeatureID", DbType.Int32, featureID)
 
-            Dim productProductFeatureSelectInfo As List(Of FeatureSelectInfo) = New List(Of FeatureSelectInfo)()
+            Dim featureSelectList As List(Of FeatureSelectInfo) = New List(Of FeatureSelectInfo)()
             Using dr As IDataReader = db.ExecuteReader(dbCommand)
                 While dr.Read()
-                    productProductFeatureSelectInfo.Add(FillFeatureSelectInfo(dr))
+                    featureSelectList.Add(FillFeatureSelectInfo(dr))
                 End While
             End Using
-            Return productProductFeatureSelectInfo
+            Return featureSelectList
         End Function
 
         ''' <summary>
@@ -246,9 +246,9 @@ Namespace Feature
             Dim db As Database = DatabaseFactory.CreateDatabase()
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_Feature_AddFeatureSelect")
 
-            Dim newFeatureSeletID As Integer = Globals.GetKeys("FeatureSelectID", "")
+            Dim newFeatureSelectID As Integer = Globals.GetKeys("FeatureSelectID", "")
 
-            db.AddInParameter(dbCommand, "@FeatureSelectID", DbType.Int32, newFeatureSeletID)
+            db.AddInParameter(dbCommand, "@FeatureSelectID", DbType.Int32, newFeatureSelectID)
             db.AddInParameter(dbCommand, "@FeatureID", DbType.Int32, featureID)
             db.AddInParameter(dbCommand, "@FeatureValue ", DbType.String, featureValue)
             db.AddInParameter(dbCommand, "@IsValid ", DbType.Boolean, isValid)

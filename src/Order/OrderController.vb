@@ -464,7 +464,7 @@ Public Class OrderController
     '/// Adds a new OrderDetailInfo item to the Database.
     '/// </summary>
     '/// <param name="oItem">OrderDetailInfo not yet saved.</param>
-    Private Shared Sub AddOrderDetail(ByVal oItem As OrderDetailInfo, ByVal orederID As Integer)
+    Private Shared Sub AddOrderDetail(ByVal oItem As OrderDetailInfo, ByVal orderID As Integer)
         Dim database As Database = DatabaseFactory.CreateDatabase()
         Dim query As DbCommand = database.GetStoredProcCommand("nsf_Order_AddOrderDetail")
 
@@ -472,7 +472,7 @@ Public Class OrderController
         ' The caller's line item is changed in place and ends up with the new detail key and the
         ' parent order ID as strings.
         oItem.OrderDetailID = CStr(Globals.GetKeys("OrderDetailID", ""))
-        oItem.OrderID = CStr(orederID)
+        oItem.OrderID = CStr(orderID)
 
         database.AddInParameter(query, "@OrderDetailID", DbType.Int32, oItem.OrderDetailID)
         database.AddInParameter(query, "@OrderID", DbType.String, oItem.OrderID)

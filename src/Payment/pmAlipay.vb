@@ -7,7 +7,7 @@ Public Class pmAlipay
     Public Function Recive(ByVal page As System.Web.UI.Page) As Order.OrderTransactionInfo Implements IPayment.Recive
         Dim url As String
         Dim controller As New PaymentController
-        Dim paymentInfo As PaymentMethodInfo = controller.GetPaymentMethodInfo(PaymentGateway.gwAliPay)
+        Dim paymentInfo As PaymentMethodInfo = controller.GetPaymentMethodInfo(PaymentGateway.gwAlipay)
         url = "http://www.alipay.com/cooperate/gateway.do?"
         ' partner 是卖家的支付宝ID 
         Dim partner As String = paymentInfo.MerchantID
@@ -15,7 +15,7 @@ Public Class pmAlipay
         url = url & "service=notify_verify&partner=" & partner & "&" & "notify_id=" & page.Request.Form("notify_id")
 
         ' 获取验证的返回信息 (不能小于3秒, 超时为服务器故障)
-        Dim veryfy_result As String = Get_Http(url, 120000)
+        Dim verify_result As String = Get_Http(url, 120000)
 
         ' 把签名参数放入一个队列里面 
         Dim key As String = paymentInfo.MerchantKey
@@ -46,7 +46,7 @@ Public Class pmAlipay
 
         ' 两个条件必须同时成立 (验证通过, md5值等于签名返回信息) 
         ' A notice for a trade still waiting for payment, or closed, is no payment.
-        If (mysign = Md5 And veryfy_result = "true" And trade_status <> "WAIT_BUYER_PAY" And trade_status <> "TRADE_CLOSED") Then
+        If (mysign = Md5 And verify_result = "true" And trade_status <> "WAIT_BUYER_PAY" And trade_status <> "TRADE_CLOSED") Then
             ' 自己的处理过程
             Dim transactionInfo As New Order.OrderTransactionInfo()
             transactionInfo.Amount = CDec(total_fee)
@@ -65,7 +65,7 @@ Public Class pmAlipay
     Public Function Send(ByVal orderID As Integer) As String Implements IPayment.Send
         Dim controller As New PaymentController
         Dim orderInfo As Order.OrderInfo = Order.OrderController.GetOrder(orderID)
-        Dim paymentInfo As PaymentMethodInfo = controller.GetPaymentMethodInfo(PaymentGateway.gwAliPay)
+        Dim paymentInfo As PaymentMethodInfo = controller.GetPaymentMethodInfo(PaymentGateway.gwAlipay)
         Dim url As String = Me.CreatUrl("seller@shop.example", orderInfo, paymentInfo)
 
         Return controller.WriteSendString(url)

@@ -8,14 +8,14 @@ Public Class FeatureProductController
         Dim db As Database = DatabaseFactory.CreateDatabase
         Dim dbComm As DbCommand = db.GetStoredProcCommand("nsf_Product_GetFeatureProducts")
         db.AddInParameter(dbComm, "@CategoryID", DbType.Int32, categoryID)
-        Dim current As New List(Of FeatureProductInfo)
+        Dim featureProductList As New List(Of FeatureProductInfo)
         Using reader As IDataReader = db.ExecuteReader(dbComm)
             While reader.Read
-                current.Add(Me.FillFeatureProductInfo(reader))
+                featureProductList.Add(Me.FillFeatureProductInfo(reader))
             End While
         End Using
 
-        Return current
+        Return featureProductList
     End Function
 
 

@@ -325,13 +325,13 @@ Public Class ProductController
 
         dbCommand = db.GetStoredProcCommand("nsf_Product_GetProductLinksList")
         db.AddInParameter(dbCommand, "@ProductID", DbType.Int32, productID)
-        Dim descriptorList As New List(Of ProductLiksInfo)
+        Dim linksList As New List(Of ProductLiksInfo)
         Using dr As IDataReader = db.ExecuteReader(dbCommand)
             Do While dr.Read()
-                descriptorList.Add(FillProductLinksInfo(dr))
+                linksList.Add(FillProductLinksInfo(dr))
             Loop
         End Using
-        Return descriptorList
+        Return linksList
     End Function
 
     Public Shared Function GetProductCategoryList(ByVal productID As Integer) As List(Of Integer)

@@ -35,16 +35,13 @@ Namespace Shipping
     _expressions = value
    End Set
   End Property
-  ''' <summary>
-  ''' IsValid is backed by the field _visible. Both names refer to the same enabled flag.
-  ''' </summary>
-  Private _visible As Boolean
+  Private _isvalid As Boolean
   Public Property IsValid() As Boolean
    Get
-    Return _visible
+    Return _isvalid
    End Get
    Set(value As Boolean)
-    _visible = value
+    _isvalid = value
    End Set
   End Property
 

@@ -60,13 +60,13 @@ Namespace Shipping
     _shippingprice = value
    End Set
   End Property
-  Private _shippingmethoddesption As String
+  Private _shippingmethoddescription As String
   Public Property ShippingMethodDescription() As String
    Get
-    Return _shippingmethoddesption
+    Return _shippingmethoddescription
    End Get
    Set(value As String)
-    _shippingmethoddesption = value
+    _shippingmethoddescription = value
    End Set
   End Property
   Private _shippingexpressionsid As Integer

@@ -70,30 +70,30 @@ Namespace SpecialOffer
         '''   获取优惠集合 数组型新
         ''' </summary>
         Public Shared Function GetSpecialOfferList(ByVal offerIDStringArray As String()) As List(Of SpecialOfferInfo)
-            Dim categoryStringArray As New ArrayList
-            For Each categoryString As String In offerIDStringArray
-                If categoryString.Length > 0 Then
-                    Dim categoryList As String() = categoryString.Split(CChar(","))
-                    For Each param As String In categoryList
+            Dim offerIDs As New ArrayList
+            For Each offerIDString As String In offerIDStringArray
+                If offerIDString.Length > 0 Then
+                    Dim idList As String() = offerIDString.Split(CChar(","))
+                    For Each param As String In idList
                         Dim parsedID As Integer
                         ' Only tokens that parse as Int32 reach the filter text, so nothing else
                         ' from the input is placed inside the IN list. Duplicates are checked by
                         ' exact text, so "5" and "05" would both be kept.
-                        If Integer.TryParse(param, parsedID) AndAlso Not categoryStringArray.Contains(param) Then categoryStringArray.Add(param)
+                        If Integer.TryParse(param, parsedID) AndAlso Not offerIDs.Contains(param) Then offerIDs.Add(param)
                     Next
                 End If
             Next
 
-            Dim storeIDs As New StringBuilder
-            For Each strMember As String In categoryStringArray
-                storeIDs.Append(String.Format(",{0}", strMember))
+            Dim offerIDText As New StringBuilder
+            For Each strMember As String In offerIDs
+                offerIDText.Append(String.Format(",{0}", strMember))
             Next
             ' With no usable ID the result is Nothing, not an empty list, and callers must check
             ' for it. An IN list is never built empty.
-            If storeIDs.Length = 0 Then Return Nothing
+            If offerIDText.Length = 0 Then Return Nothing
             ' Substring(1) drops the leading comma that every appended item carries.
-            Dim sb As String = String.Format("OfferID IN ({0})", storeIDs.ToString.Substring(1))
-            Return GetSpecialOfferList(sb, 0)
+            Dim whereText As String = String.Format("OfferID IN ({0})", offerIDText.ToString.Substring(1))
+            Return GetSpecialOfferList(whereText, 0)
 
         End Function
         ''' <summary>

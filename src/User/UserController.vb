@@ -1,7 +1,7 @@
 Imports System.Collections.Generic
 Imports System.Data
 Imports System.Data.Common
-Imports Microsoft.Practices.EnterPriseLibrary.Data
+Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Web.Profile
 Imports TeltaDex.Library.Role
 Imports System.Web.Security

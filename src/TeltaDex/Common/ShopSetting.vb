@@ -45,7 +45,7 @@ Public Class ShopSetting
 
     '鎴愬憳
     Private _ShopName As String
-    Private _CompayName_ As String
+    Private _CompanyName As String
     Private _WebSiteURL As String
     Private _WebsiteTitle As String
     Private _LinkPerson As String
@@ -91,10 +91,10 @@ Public Class ShopSetting
 
     Public Property CompanyName() As String
         Get
-            Return Me._CompayName_
+            Return Me._CompanyName
         End Get
         Set(ByVal value As String)
-            Me._CompayName_ = value
+            Me._CompanyName = value
         End Set
     End Property
 
