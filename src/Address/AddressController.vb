@@ -40,7 +40,6 @@ Public Class AddressController
         Dim db As Database = DatabaseFactory.CreateDatabase()
         Dim cmd As DbCommand = db.GetStoredProcCommand("nsf_Address_GetAddress")
         db.AddInParameter(cmd, "@AddressID", DbType.Int32, AddressID)
-        Dim results As New List(Of AddressInfo)
         Using reader As IDataReader = db.ExecuteReader(cmd)
             ' Only the first row is used. Nothing is returned when the id is not found.
             While reader.Read

@@ -28,7 +28,6 @@ Namespace Brand
         End Function
 
         Public Function GetBrand(ByVal BrandID As Integer) As BrandInfo
-            Dim list As New List(Of BrandInfo)
             Dim db As Database = DatabaseFactory.CreateDatabase
             Dim cmd As DbCommand = db.GetStoredProcCommand("nsf_Brand_GetBrand")
             db.AddInParameter(cmd, "@BrandID", DbType.Int32, BrandID)

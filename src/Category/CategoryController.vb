@@ -117,9 +117,7 @@ Namespace Category
             Dim db As Database = DatabaseFactory.CreateDatabase
             Dim cmd As DbCommand = db.GetStoredProcCommand("nsf_Category_GetCategoryList")
             db.AddInParameter(cmd, "CategoryFatherID", DbType.Int32, categoryFatherID)
-            Dim ds As DataSet = Nothing
-            ds = db.ExecuteDataSet(cmd)
-            Return ds
+            Return db.ExecuteDataSet(cmd)
         End Function
 
         Public Shared Function GetCategoryChildList(ByVal categoryID As Integer) As String

@@ -34,7 +34,7 @@ Namespace Category
                              ByVal IsOnlyTop As Boolean, _
                              ByVal PathSeparator As String)
             Using dv As New DataView(dt)
-                dv.RowFilter = "CategoryFatherID = " & categoryFatherID.ToString()
+                dv.RowFilter = "CategoryFatherID = " & categoryFatherID
                 Dim categoryID As String
                 For Each drv As DataRowView In dv
 
@@ -47,7 +47,7 @@ Namespace Category
                         FullCategoryName = drv("CategoryName")
                     End If
 
-                    listControl.Items.Add(New ListItem(FullCategoryName, CStr(CInt(categoryID))))
+                    listControl.Items.Add(New ListItem(FullCategoryName, categoryID))
                     ' IsOnlyTop stops the walk after the first level. Deeper calls always pass
                     ' False.
                     If Not IsOnlyTop Then

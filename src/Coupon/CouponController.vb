@@ -45,7 +45,7 @@ Namespace Coupon
         Public Sub DeleteCoupon(CouponID As Integer)
             Dim db As Database = DatabaseFactory.CreateDatabase()
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_Coupon_DeleteCoupon")
-            db.AddInParameter(dbCommand, "@CouponID", DbType.Int32, CouponID.ToString())
+            db.AddInParameter(dbCommand, "@CouponID", DbType.Int32, CouponID)
             db.ExecuteNonQuery(dbCommand)
         End Sub
 

@@ -113,7 +113,7 @@ Public Class OrderController
     End Function
     Public Shared Function GetNotProcessedOrder() As Integer
         ' Counts the orders whose status is stored as 0.
-        Dim where As String = String.Format("OrderStatus={0}", 0)
+        Dim where As String = String.Format("OrderStatus={0}", CInt(OrderStatus.Created))
         Return GetOrderNumberByPage(where)
     End Function
 

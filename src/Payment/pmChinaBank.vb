@@ -40,7 +40,7 @@ Public Class pmChinaBank
                 Dim tranInfo As New Order.OrderTransactionInfo
                 tranInfo.Amount = CDec(v_amount)
                 tranInfo.OrderNumber = v_oid
-                tranInfo.PaymentTypeID = 3
+                tranInfo.PaymentTypeID = PaymentGateway.gwChinaBank
                 tranInfo.TransactionDate = Date.MinValue
                 Return tranInfo
             End If

@@ -71,7 +71,7 @@ Public Class ProductBookmarkController
             If cookieCol.Values(i).Length = 0 Then
                 Return Nothing
             End If
-            Dim splitData() As String = cookieCol.Values(i).Split(CChar("|"))
+            Dim splitData() As String = cookieCol.Values(i).Split("|"c)
             Dim productID As Integer
             ' An entry that is not "id|name", as a cookie the client changed may hold, also gives Nothing.
             If splitData.Length <> 2 OrElse Not Integer.TryParse(splitData(0), productID) Then Return Nothing

@@ -62,7 +62,6 @@ Public Class ProductController
 
 #Region " Query "
     Public Shared Function GetProductIDStringByCategoryID(ByVal categoryID As Integer) As String
-        Dim prodList As New List(Of ProductInfo)
         Dim db As Database = DatabaseFactory.CreateDatabase()
         Dim dbCommand As DbCommand
         dbCommand = db.GetStoredProcCommand("nsf_Product_GetProductIDByCategoryID")
@@ -84,7 +83,6 @@ Public Class ProductController
     End Function
 
     Public Shared Function GetProductNormalImagePath(ByVal ProductID As Integer) As String
-        Dim prodList As New List(Of ProductImageInfo)
         Dim db As Database = DatabaseFactory.CreateDatabase()
         Dim dbCommand As DbCommand
         dbCommand = db.GetStoredProcCommand("nsf_Product_GetProductImageList")
@@ -603,7 +601,7 @@ Public Class ProductController
     Private Shared Function FillProductLinksInfo(ByVal reader As IDataReader) As ProductLiksInfo
         Dim prodLink As New ProductLiksInfo
 
-        prodLink.ProductLinksID = CType(reader("ProductLinksID").ToString, Integer)
+        prodLink.ProductLinksID = CType(reader("ProductLinksID"), Integer)
         prodLink.LinkType = CType(reader("LinkType"), Integer)
         prodLink.ProductID = CType(reader("ProductID"), Integer)
         prodLink.ProductName = CType(reader("ProductName"), String)

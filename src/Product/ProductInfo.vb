@@ -58,10 +58,6 @@ Namespace Product
         Public Property Price As String
     End Class
 
-    ''' <summary>One image row of a product.</summary>
-    Public Class ProductImageInfo
-    End Class
-
     ''' <summary>A feature of a product with its value.</summary>
     Public Class ProductFeatureInfo
         Public Sub New(ByVal name As String, ByVal value As String)

@@ -22,7 +22,7 @@ Namespace SpecialOffer
             Dim db As Database = DatabaseFactory.CreateDatabase()
             Dim dbCommand As DbCommand = db.GetStoredProcCommand("nsf_SpecialOffer_AddSpecialOffer")
             db.AddInParameter(dbCommand, "@OfferID", DbType.Int32, iOfferID)
-            db.AddInParameter(dbCommand, "@Title", DbType.String, title.Replace("'", "'"))
+            db.AddInParameter(dbCommand, "@Title", DbType.String, title)
             db.ExecuteNonQuery(dbCommand)
             Return iOfferID
 
@@ -53,7 +53,7 @@ Namespace SpecialOffer
         Public Shared Function GetSpecialOfferList(ByVal IsOnlyAvailable As Boolean) As List(Of SpecialOfferInfo)
             ' The filter text is built here as Status=0 and goes to the procedure as the where
             ' string. The Boolean argument does not change it.
-            Dim str As String = String.Format("Status={0}", (0).ToString)
+            Dim str As String = String.Format("Status={0}", CInt(SpecialOfferStatus.Available).ToString)
             Return GetSpecialOfferList(str, 0)
         End Function
         ''' <summary>
@@ -61,7 +61,7 @@ Namespace SpecialOffer
         ''' </summary>
         Public Shared Function GetSpecialOfferList(ByVal IsOnlyAvailable As Boolean, ByVal top As Integer) As List(Of SpecialOfferInfo)
             ' Same fixed Status=0 filter as the overload above; only top is passed through.
-            Dim str As String = String.Format("Status={0}", (0).ToString)
+            Dim str As String = String.Format("Status={0}", CInt(SpecialOfferStatus.Available).ToString)
             Return GetSpecialOfferList(str, top)
         End Function
 
@@ -73,7 +73,7 @@ Namespace SpecialOffer
             Dim offerIDs As New ArrayList
             For Each offerIDString As String In offerIDStringArray
                 If offerIDString.Length > 0 Then
-                    Dim idList As String() = offerIDString.Split(CChar(","))
+                    Dim idList As String() = offerIDString.Split(","c)
                     For Each param As String In idList
                         Dim parsedID As Integer
                         ' Only tokens that parse as Int32 reach the filter text, so nothing else

@@ -290,7 +290,6 @@ Namespace User
 
         Public Function AddUser(ByVal objUser As UserInfo) As Integer
             Dim retUserID As Integer = -1
-            Dim status As MembershipCreateStatus = MembershipCreateStatus.Success
 
             Try
                 '增添用户信息

@@ -147,7 +147,7 @@ Namespace WantBuy
                 db.AddInParameter(cmd, "@Type", DbType.Int32, CInt(type))
                 db.AddInParameter(cmd, "@UserName", DbType.String, userName)
                 db.AddInParameter(cmd, "@WantBuyNumber", DbType.String, GetWantBuyNumber())
-                db.AddInParameter(cmd, "@OrderStatus", DbType.Int32, 0)
+                db.AddInParameter(cmd, "@OrderStatus", DbType.Int32, CInt(Order.OrderStatus.Created))
                 db.AddInParameter(cmd, "@AddressID", DbType.Int32, addressID)
                 db.ExecuteNonQuery(cmd)
                 Return wantBuyID
