@@ -7,10 +7,8 @@ Namespace Feature
 
 #Region "Constructor"
         ''' <summary>
-        ''' Name and Description start as empty text rather than Nothing. This keeps
-        ''' FeatureController's Replace calls on them from throwing for an object whose text was
-        ''' never set. ItemOrder starts at 0 and IsValid at False, so an unset group is sent as not
-        ''' valid.
+        ''' Name and Description start as empty text rather than Nothing. ItemOrder starts at 0 and
+        ''' IsValid at False, so an unset group is sent as not valid.
         ''' </summary>
         Public Sub New()
             _FeatureGroupName = ""
@@ -48,8 +46,6 @@ Namespace Feature
                 Return _FeatureGroupName
             End Get
             Set(value As String)
-                ' Setting Nothing here makes the add and update calls throw on Replace. Set empty
-                ' text instead when there is no name.
                 _FeatureGroupName = value
             End Set
         End Property
@@ -62,8 +58,6 @@ Namespace Feature
                 Return _Description
             End Get
             Set(value As String)
-                ' Setting Nothing here makes AddFeatureGroup and UpdataFeatureGroup throw when
-                ' they double the quotes.
                 _Description = value
             End Set
         End Property
