@@ -10,8 +10,8 @@ Namespace Category
 #Region "Private Member Variables"
     ''' <summary>
     ''' ImagePath, MetaKeywords and MetaDescription start as empty strings. CategoryName and
-    ''' Description start as Nothing. Nothing in this class validates any value, and the shipping
-    ''' controller neither reads nor writes it.
+    ''' Description start as Nothing. Nothing in this class validates any value, and no
+    ''' controller reads or writes it.
     ''' </summary>
     Private _ShopCategoryID As Int32
     Private _ShopID As Int32
